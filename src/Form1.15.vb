@@ -156,6 +156,56 @@ L3:
         Debug.Print("---- MatrixA  and Vector b   ----")
     End Sub
 
+    ''' <summary>
+    ''' Sets ground to 0 V and every node that an acV, pV or dcV ties to a known node, then flags
+    ''' the super, under and op-amp nodes whose rows the fill routines write.
+    ''' </summary>
+    Private Sub comCheckNodeVoltageAndAttribute()
+        Dim i, k, No1, No2, NoV As Integer
+        Node(Label2NoNode(RefGround)).VComplex32 = com2Complex(0.0, 0.0)
+        NoV = 0
+        For k = 0 To NoElement
+            If ele(k).Name = "acV" Or ele(k).Name = "pV" Or ele(k).Name = "dcV" Then NoV += 1
+        Next
+        ' Each pass fixes only the nodes one source away from a known node, so NoV + 1 passes
+        ' reach the far end of any chain of sources. A known node is never overwritten.
+        For i = 0 To NoV
+            For k = 0 To NoElement
+                If ele(k).Name = "acV" Or ele(k).Name = "pV" Or ele(k).Name = "dcV" Then
+                    No1 = Label2NoNode(ele(k).L1)
+                    No2 = Label2NoNode(ele(k).L2)
+                    If Node(No1).VComplex32 <> Empty And Node(No2).VComplex32 = Empty Then _
+                        Node(No2).VComplex32 = Node(No1).VComplex32 - ele(k).ValueComplex32
+                    If Node(No2).VComplex32 <> Empty And Node(No1).VComplex32 = Empty Then _
+                        Node(No1).VComplex32 = Node(No2).VComplex32 + ele(k).ValueComplex32
+                End If
+            Next
+        Next
+
+        For k = 0 To NoElement
+            Select Case ele(k).Name
+                Case "OpAmp"
+                    Node(Label2NoNode(ele(k).pLabel)).OpAmpNode = True
+                    Node(Label2NoNode(ele(k).nLabel)).OpAmpNode = True
+                    Node(Label2NoNode(ele(k).oLabel)).OpAmpNode = True
+                Case "acV", "pV", "dcV", "Vcvs", "Ccvs"
+                    No1 = Label2NoNode(ele(k).L1)
+                    No2 = Label2NoNode(ele(k).L2)
+                    If Node(No1).VComplex32 = Empty And Node(No2).VComplex32 = Empty Then
+                        ele(k).SuperNode = True
+                        Node(No1).SuperNode = True
+                        Node(No2).SuperNode = True
+                    End If
+                    ' A dependent source with one end known makes the other end an under node,
+                    ' whose row is the source's constraint.
+                    If ele(k).Name = "Vcvs" Or ele(k).Name = "Ccvs" Then
+                        If Node(No2).VComplex32 <> Empty And Node(No1).VComplex32 = Empty Then Node(No1).UnderNode = True
+                        If Node(No1).VComplex32 <> Empty And Node(No2).VComplex32 = Empty Then Node(No2).UnderNode = True
+                    End If
+            End Select
+        Next
+    End Sub
+
     Private Sub CheckNode2EleL2()
         'To check L2 signs
         ' L2+  B  +  ======> L2+=-L2- 

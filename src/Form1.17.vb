@@ -57,6 +57,75 @@ Partial Public Class Form1
         Next
         AllPlot()
     End Sub
+    ''' <summary>
+    ''' Sets every element's current from the solved node voltages. A current flows from L1 to L2
+    ''' through the element; a voltage-type source's current is the one it sends out of L1, found
+    ''' by KCL at L1, or at L2 when L1 holds another source whose current is not known yet.
+    ''' </summary>
+    Private Sub comCalculateElementCurrent()
+        Dim i, k, pass As Integer
+        Dim Known(NoElement) As Boolean
+        Dim Sum As Complex32
+        For i = 0 To NoElement
+            ele(i).CComplex32 = com2Complex(0.0, 0.0)
+            Known(i) = True
+            Select Case ele(i).Name
+                Case "R", "L", "C", "Z"
+                    ele(i).CComplex32 = (Node(Label2NoNode(ele(i).L1)).VComplex32 - Node(Label2NoNode(ele(i).L2)).VComplex32) / ele(i).ValueComplex32
+                Case "acI", "pI", "dcI"
+                    ele(i).CComplex32 = ele(i).ValueComplex32
+                Case "Cccs"
+                    ele(i).CComplex32 = (Node(Label2NoNode(ele(i).CccsLabel1)).VComplex32 - Node(Label2NoNode(ele(i).CccsLabel2)).VComplex32) * ele(i).ValueComplex32 / ele(i).depZ
+                Case "Vccs"
+                    ele(i).CComplex32 = (Node(Label2NoNode(ele(i).VccsLabel1)).VComplex32 - Node(Label2NoNode(ele(i).VccsLabel2)).VComplex32) * ele(i).ValueComplex32
+                Case "OpAmp"
+                    For k = 0 To NoElement
+                        If ele(k).Name = "R" Or ele(k).Name = "L" Or ele(k).Name = "C" Or ele(k).Name = "Z" Then
+                            If ele(i).oLabel = ele(k).L1 Then ele(i).CComplex32 += (Node(Label2NoNode(ele(k).L1)).VComplex32 - Node(Label2NoNode(ele(k).L2)).VComplex32) / ele(k).ValueComplex32
+                            If ele(i).oLabel = ele(k).L2 Then ele(i).CComplex32 += (Node(Label2NoNode(ele(k).L2)).VComplex32 - Node(Label2NoNode(ele(k).L1)).VComplex32) / ele(k).ValueComplex32
+                        End If
+                    Next
+                Case "acV", "pV", "dcV", "Vcvs", "Ccvs"
+                    Known(i) = False
+            End Select
+        Next
+        ' Each pass settles the sources next to ones already known.
+        For pass = 0 To NoElement
+            For i = 0 To NoElement
+                If Known(i) Then Continue For
+                If comCurrentLeavingNode(i, ele(i).L1, Known, Sum) Then
+                    ele(i).CComplex32 = Sum : Known(i) = True
+                ElseIf comCurrentLeavingNode(i, ele(i).L2, Known, Sum) Then
+                    ele(i).CComplex32 = -Sum : Known(i) = True
+                End If
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Sums the currents that leave node Label through every element but iEle. Returns False when
+    ''' a voltage-type source there has no known current yet.
+    ''' </summary>
+    Private Function comCurrentLeavingNode(ByVal iEle As Integer, ByVal Label As Integer, ByVal Known() As Boolean, ByRef Sum As Complex32) As Boolean
+        Sum = com2Complex(0.0, 0.0)
+        For k As Integer = 0 To NoElement
+            If k = iEle Then Continue For
+            If ele(k).Name = "OpAmp" Then
+                If ele(k).oLabel = Label Then Sum -= ele(k).CComplex32
+                Continue For
+            End If
+            If ele(k).L1 <> Label And ele(k).L2 <> Label Then Continue For
+            If Not Known(k) Then Return False
+            Select Case ele(k).Name
+                Case "R", "L", "C", "Z", "acI", "pI", "dcI", "Cccs", "Vccs"
+                    If ele(k).L1 = Label Then Sum += ele(k).CComplex32 Else Sum -= ele(k).CComplex32
+                Case "acV", "pV", "dcV", "Vcvs", "Ccvs"
+                    If ele(k).L1 = Label Then Sum -= ele(k).CComplex32 Else Sum += ele(k).CComplex32
+            End Select
+        Next
+        Return True
+    End Function
+
     Private Sub comFillAandbFromNode()
         Dim i, iNode As Integer
         For i = 0 To SuDeclare.CalNo
@@ -131,10 +200,10 @@ Partial Public Class Form1
         Next
     End Sub
     Private Sub comFillAb(ByVal row As Integer, ByVal col As Integer, ByVal Avalue As Complex32, ByVal NodeVoltage As Complex32)
-        ' Zero voltage marks an unknown node, so the coefficient stays in A. A nonzero known
-        ' voltage is moved to the right side instead: Avalue -0.25 with a known 10 V gives cb(row)
-        ' += 2.5.
-        If NodeVoltage = Empty Then 'i.e. empty, Float32 default value is 0. - Empty
+        ' The Empty marker (EmptySingle in both parts) marks an unknown node, so the coefficient
+        ' stays in A. A known voltage is moved to the right side instead: Avalue -0.25 with a
+        ' known 10 V gives cb(row) += 2.5.
+        If NodeVoltage = Empty Then
             cA(row, col) += Avalue
             Exit Sub
         End If

@@ -315,7 +315,7 @@ Partial Public Class Form1
         Dim x2 = v.ToArray
 
 
-        For Each x In x2
+        For Each x As Double In x2
             Debug.Print(CStr(x))
         Next
 
@@ -328,7 +328,7 @@ Partial Public Class Form1
         ' complex roots.
         Dim a() As Double = New Double(5) {6.0, -7.0, 0.0, 1.0, 4.0, 3.0}
 
-        Dim poly As Polynomial = New Polynomial(a)
+        Dim poly As MathNet.Numerics.Polynomial = New MathNet.Numerics.Polynomial(a)
         Dim z = poly.Roots()
         Debug.Print("r.length= " & CStr(z.Length))
         Debug.Print(z(0).ToString & "   " & z(1).ToString)
@@ -336,16 +336,16 @@ Partial Public Class Form1
         ' b stands for x − 2.
         b(0) = -2
         b(1) = 1
-        Dim poly2 As Polynomial = New Polynomial(b)
+        Dim poly2 As MathNet.Numerics.Polynomial = New MathNet.Numerics.Polynomial(b)
         Debug.Print(poly.ToString)
         ' The result is a (quotient, remainder) tuple. By the remainder theorem the remainder
         ' is p(2) = 160.
-        Dim z1 As Object = Polynomial.DivideRemainder(poly, poly2)
+        Dim z1 As Object = MathNet.Numerics.Polynomial.DivideRemainder(poly, poly2)
         Debug.Print(z1.item1.ToString & "   " & z1.item2.ToString)
-        Dim poly3 = Polynomial.Multiply(poly, poly2)
+        Dim poly3 = MathNet.Numerics.Polynomial.Multiply(poly, poly2)
         Debug.Print(poly3.ToString)
         ' Only the first two coefficients change: 8 − 8x + x³ + 4x⁴ + 3x⁵.
-        Dim poly4 = Polynomial.Subtract(poly, poly2)
+        Dim poly4 = MathNet.Numerics.Polynomial.Subtract(poly, poly2)
         Debug.Print(poly4.ToString)
 
         Dim s = poly.Roots

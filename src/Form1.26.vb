@@ -158,7 +158,7 @@ Partial Public Class Form1
 		z.Print("(1,2,1)")
 
 		Dim x1, x2 As Complex32
-		x1 = z.s2jOmega(4)
+		x1 = z.s2jOmega(4.0)
 		Debug.Print("a.real==== " & CStr(x1.Real) & "   a.img== " & CStr(x1.Imaginary))
 		x2 = x1 / 2
 		Debug.Print("b.real==== " & CStr(x2.Real) & "   b.img== " & CStr(x2.Imaginary))

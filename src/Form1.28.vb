@@ -356,32 +356,32 @@ Partial Public Class Form1
 
     Private Sub 檔案(ByVal s As String)
         ' read files 
-        FileNamePathWhole = s
+        SuFile.FileNamePathWhole = s
         ' The scan stops at the last backslash. A path with no backslash leaves FileName, FigPath
         ' and FigDirectory as they were from the previous file.
-        For i = Len(FileNamePathWhole) To 1 Step -1
-            If Mid(FileNamePathWhole, i, 1) = "\" Then
-                FileName = Mid(FileNamePathWhole, i + 1, Len(FileNamePathWhole) - i)
+        For i = Len(SuFile.FileNamePathWhole) To 1 Step -1
+            If Mid(SuFile.FileNamePathWhole, i, 1) = "\" Then
+                SuFile.FileName = Mid(SuFile.FileNamePathWhole, i + 1, Len(SuFile.FileNamePathWhole) - i)
                 ' The last four characters are dropped, which removes a three-letter extension
                 ' with its dot. A name shorter than four characters makes Mid get a negative
                 ' length and throw.
-                FileName = Mid(FileName, 1, Len(FileName) - 4)
-                FigPath = Mid(FileNamePathWhole, 1, i - 1)
-                FigDirectory = FigPath + "\" + FileName
-                FigDirName = FileName
+                SuFile.FileName = Mid(SuFile.FileName, 1, Len(SuFile.FileName) - 4)
+                SuFile.FigPath = Mid(SuFile.FileNamePathWhole, 1, i - 1)
+                SuFile.FigDirectory = SuFile.FigPath + "\" + SuFile.FileName
+                SuFile.FigDirName = SuFile.FileName
                 Exit For
             End If
         Next
-        GBCircuit.Text = "File Name : " + FileName
+        GBCircuit.Text = "File Name : " + SuFile.FileName
         Debug.Print(" FileName===== ")
-        Debug.Print(FileName)
-        Debug.Print(FigPath)
+        Debug.Print(SuFile.FileName)
+        Debug.Print(SuFile.FigPath)
         ' The last character of the bare file name is dropped before "a.fig" or ".txt" is added.
         ' For example, "C:\c\ckt1b.txt" gives FullPathFig "C:\c\ckt1a.fig" and FullPath
         ' "C:\c\ckt1.txt". An empty file name makes Mid get length -1 and throw.
-        FullPath = Mid(FileName, 1, FileName.Length - 1)
-        FullPathFig = FigPath + "\" + FullPath + "a.fig"
-        FullPath = FigPath + "\" + FullPath + ".txt"
+        FullPath = Mid(SuFile.FileName, 1, SuFile.FileName.Length - 1)
+        FullPathFig = SuFile.FigPath + "\" + FullPath + "a.fig"
+        FullPath = SuFile.FigPath + "\" + FullPath + ".txt"
         Debug.Print("fileName=== " + FullPath)
         Debug.Print(s)
     End Sub

@@ -84,7 +84,7 @@ Partial Public Class Form1
         If Fdata(CircuitComboBox.SelectedIndex, 2).Length = 0 Then Exit Sub
         FdataSeperateCircuitFigContent(Fdata(CircuitComboBox.SelectedIndex, 2))
     End Sub
-    Private Sub Form1_Activated(sender As Object, e As EventArgs)
+    Private Sub Form1_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         Dim SuColor As System.Drawing.Color
         Me.Text = "CYVOLIO - Circuit Analysis"
 

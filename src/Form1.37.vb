@@ -243,6 +243,221 @@ Partial Public Class Form1
         If No > 1 Then PlotLine(suComp(PlotCompNo).C2x, suComp(PlotCompNo).C2y, ele(PlotCompNo).Nx2, ele(PlotCompNo).Ny2)
         If No > 2 Then PlotLine(suComp(PlotCompNo).C3x, suComp(PlotCompNo).C3y, ele(PlotCompNo).Nx3, ele(PlotCompNo).Ny3)
     End Sub
+    ''' <summary>
+    ''' Loads a symbol's local points (x, y pairs; +x toward pin 1, or toward pin 3 for OpAmp and
+    ''' SPDT, away from the base for npn/pnp) into P, mirrors y when SFLIP is set, turns them onto
+    ''' the screen rows PP and takes the symbol's pen. Returns the last row.
+    ''' </summary>
+    Private Function PlotCompPoints(ByVal ParamArray xy() As Integer) As Integer
+        Dim k As Integer = suNo.PlotCompNo
+        Dim n As Integer = xy.Length \ 2 - 1
+        For i = 0 To n
+            P(i) = New Point(xy(2 * i), If(suComp(k).SymbolSwitch <> 0, -xy(2 * i + 1), xy(2 * i + 1)))
+        Next
+        PlotCompRotation(n, suComp(k).Cx, suComp(k).Cy, suComp(k).Rotation)
+        penSet = New Pen(suComp(k).ColorSymbol, 2)
+        Return n
+    End Function
+
+    ''' <summary>
+    ''' Takes the terminal points from rows p1, p2 (and p3) of PP and draws the leads to the nodes.
+    ''' </summary>
+    Private Sub PlotCompPins(ByVal p1 As Integer, ByVal p2 As Integer, Optional ByVal p3 As Integer = -1)
+        Dim k As Integer = suNo.PlotCompNo
+        suComp(k).C1x = PP(p1, 0) : suComp(k).C1y = PP(p1, 1)
+        suComp(k).C2x = PP(p2, 0) : suComp(k).C2y = PP(p2, 1)
+        If p3 >= 0 Then suComp(k).C3x = PP(p3, 0) : suComp(k).C3y = PP(p3, 1)
+        PlotLineEle2Node(If(p3 < 0, 2, 3))
+    End Sub
+
+    Private Sub PlotCompR()
+        suComp(suNo.PlotCompNo).TypeNo = 1
+        Dim n As Integer = PlotCompPoints(30, 0, 20, 0, 15, -7, 5, 7, -5, -7, -15, 7, -20, 0, -30, 0)
+        PlotLinesSymbol(0, n)
+        PlotCompPins(0, n)
+        PlotCompLabel(0, n, 10)
+    End Sub
+
+    Private Sub PlotCompL()
+        Dim k As Integer = suNo.PlotCompNo
+        suComp(k).TypeNo = If(ele(k).Name = "LI" Or ele(k).ValueInI <> "", 8, 0)
+        ' Four arcs of radius 5 between x = 20 and x = -20, seven points each.
+        Dim xy As New List(Of Integer)({30, 0})
+        For bump As Integer = 0 To 3
+            For d As Integer = 0 To 180 Step 30
+                xy.Add(CInt(15 - 10 * bump + 5 * Cos(d * deg2pi))) : xy.Add(CInt(-5 * Sin(d * deg2pi)))
+            Next
+        Next
+        xy.AddRange({-30, 0})
+        Dim n As Integer = PlotCompPoints(xy.ToArray)
+        PlotLinesSymbol(0, n)
+        PlotCompPins(0, n)
+        PlotCompLabel(0, n, 10)
+    End Sub
+
+    Private Sub PlotCompC()
+        Dim k As Integer = suNo.PlotCompNo
+        suComp(k).TypeNo = If(ele(k).Name = "CI" Or ele(k).ValueInI <> "", 7, 2)
+        PlotCompPoints(30, 0, 4, 0, 4, -12, 4, 12, -4, -12, -4, 12, -4, 0, -30, 0)
+        PlotLine(0, 1) : PlotLine(2, 3) : PlotLine(4, 5) : PlotLine(6, 7)
+        PlotCompPins(0, 7)
+        PlotCompLabel(0, 7, 14)
+    End Sub
+
+    Private Sub PlotCompRectangle(ByVal s As String)
+        suComp(suNo.PlotCompNo).TypeNo = If(s = "S", 14, 13)
+        PlotCompPoints(30, 0, 20, 0, 20, -8, -20, -8, -20, 8, 20, 8, 20, 0, -20, 0, -30, 0)
+        PlotLinesSymbol(0, 6) : PlotLine(7, 8)
+        PlotCompPins(0, 8)
+        PlotCompLabel(0, 8, 10)
+    End Sub
+
+    ''' <summary>
+    ''' The round body shared by the independent sources: leads from the pins to a circle of
+    ''' radius 15 about the centre. Rows 0 and 3 are the terminal points.
+    ''' </summary>
+    Private Sub PlotCompSourceBody(ByVal ParamArray marks() As Integer)
+        Dim k As Integer = suNo.PlotCompNo
+        Dim xy As New List(Of Integer)({30, 0, 15, 0, -15, 0, -30, 0})
+        xy.AddRange(marks)
+        PlotCompPoints(xy.ToArray)
+        PlotLine(0, 1) : PlotLine(2, 3)
+        PlotCircleSymbol(suComp(k).Cx, suComp(k).Cy, 15 * PlotScale)
+        PlotCompPins(0, 3)
+    End Sub
+
+    Private Sub PlotCompDC()
+        suComp(suNo.PlotCompNo).TypeNo = 5
+        ' + on the pin-1 side, - on the pin-2 side.
+        PlotCompSourceBody(4, 0, 12, 0, 8, -4, 8, 4, -8, -4, -8, 4)
+        PlotLine(4, 5) : PlotLine(6, 7) : PlotLine(8, 9)
+        PlotCompLabel(0, 3, 18)
+    End Sub
+
+    Private Sub PlotCompCurrent()
+        suComp(suNo.PlotCompNo).TypeNo = 11
+        PlotCompSourceBody(10, 0, -10, 0)
+        PlotArrowName(PP(4, 0), PP(4, 1), PP(5, 0), PP(5, 1), "", suComp(suNo.PlotCompNo).ColorSymbol, 6)
+        PlotCompLabel(0, 3, 18)
+    End Sub
+
+    ''' <summary>
+    ''' acV/acI, pV/pI and sV/sI: a circle with a sine mark for a voltage, an arrow toward pin 2
+    ''' for a current.
+    ''' </summary>
+    Private Sub PlotCompAc(ByVal s As String)
+        suComp(suNo.PlotCompNo).TypeNo = 10
+        If s = "I" Then
+            PlotCompCurrent()
+            suComp(suNo.PlotCompNo).TypeNo = 10
+        Else
+            PlotCompSourceBody(0, -9, 3, -5, 0, 0, -3, 5, 0, 9)
+            PlotLinesSymbol(4, 8)
+        End If
+        PlotCompLabel(0, 3, 18)
+    End Sub
+
+    ''' <summary>
+    ''' The dependent sources: a diamond with + and - marks for a voltage, an arrow toward pin 2
+    ''' for a current.
+    ''' </summary>
+    Private Sub PlotCompRhombus(ByVal s As String)
+        suComp(suNo.PlotCompNo).TypeNo = 53
+        PlotCompPoints(30, 0, 18, 0, 0, -14, -18, 0, 0, 14, 18, 0, -18, 0, -30, 0,
+                       4, 0, 12, 0, 8, -4, 8, 4, -8, -4, -8, 4, 10, 0, -10, 0)
+        PlotLinesSymbol(1, 5) : PlotLine(0, 1) : PlotLine(6, 7)
+        If s = "I" Then
+            PlotArrowName(PP(14, 0), PP(14, 1), PP(15, 0), PP(15, 1), "", suComp(suNo.PlotCompNo).ColorSymbol, 6)
+        Else
+            PlotLine(8, 9) : PlotLine(10, 11) : PlotLine(12, 13)
+        End If
+        PlotCompPins(0, 7)
+        PlotCompLabel(0, 7, 18)
+    End Sub
+
+    ''' <summary>
+    ''' SubType 0 (SClose) draws the blade open, 7 (SOpen) closed, 1 (SPDT) from the common pole
+    ''' at pin 3 to the throw of pin 1.
+    ''' </summary>
+    Private Sub PlotCompSwitch()
+        Dim k As Integer = suNo.PlotCompNo
+        If suComp(k).SubType = "1" Then
+            PlotCompPoints(12, 0, -12, -10, -12, 10)
+            PlotLine(0, 1)
+            PlotCompPins(1, 2, 0)
+        Else
+            PlotCompPoints(30, 0, 12, 0, -12, 0, -30, 0, 10, -12)
+            PlotLine(0, 1) : PlotLine(2, 3)
+            PlotLine(2, If(suComp(k).SubType = "7", 1, 4))
+            PlotCompPins(0, 3)
+        End If
+        For i = 0 To If(suComp(k).SubType = "1", 2, 3)
+            PlotCircle(PP(i, 0), PP(i, 1), 3, suComp(k).ColorSymbol, 1)
+        Next
+        PlotCompLabel(0, 1, 16)
+    End Sub
+
+    ''' <summary>
+    ''' A triangle pointing to the output (pin 3), with the + input (pin 1) and the - input (pin 2)
+    ''' on its back.
+    ''' </summary>
+    Private Sub PlotCompOpAmp741()
+        suComp(suNo.PlotCompNo).TypeNo = 40
+        PlotCompPoints(-20, -25, 25, 0, -20, 25, -20, -25, -20, -12, -20, 12,
+                       -16, -12, -10, -12, -13, -15, -13, -9, -16, 12, -10, 12)
+        PlotLinesSymbol(0, 3)
+        PlotLine(6, 7) : PlotLine(8, 9) : PlotLine(10, 11)
+        PlotCompPins(4, 5, 1)
+        PlotCompLabel(0, 1, 12)
+    End Sub
+
+    ''' <summary>
+    ''' The base bar faces pin 2; the collector (pin 1) and the emitter (pin 3) leave it on the far
+    ''' side, with the emitter's arrow pointing out (npn) or in (pnp).
+    ''' </summary>
+    Private Sub PlotCompTransistor(ByVal npn As Boolean)
+        Dim k As Integer = suNo.PlotCompNo
+        suComp(k).TypeNo = If(npn, 22, 21)
+        PlotCompPoints(-5, -12, -5, 12, -5, -6, 12, -18, -5, 6, 12, 18, -5, 0)
+        PlotLine(0, 1) : PlotLine(2, 3)
+        If npn Then
+            PlotArrowName(PP(4, 0), PP(4, 1), PP(5, 0), PP(5, 1), "", suComp(k).ColorSymbol, 6)
+        Else
+            PlotArrowName(PP(5, 0), PP(5, 1), PP(4, 0), PP(4, 1), "", suComp(k).ColorSymbol, 6)
+        End If
+        PlotCompPins(3, 6, 5)
+        PlotCompLabel(0, 1, 12)
+    End Sub
+
+    Private Sub PlotCompNPN()
+        PlotCompTransistor(True)
+    End Sub
+
+    Private Sub PlotCompPNP()
+        PlotCompTransistor(False)
+    End Sub
+
+    ''' <summary>
+    ''' A box between the element's two handles, placed about the centre the first time.
+    ''' </summary>
+    Private Sub PlotCompBLOCK(ByVal s As String)
+        Dim k As Integer = suNo.PlotCompNo
+        suComp(k).TypeNo = 15
+        suComp(k).ValueText = s
+        If ele(k).Block1X = EmptySingle Then
+            ele(k).Block1X = suComp(k).Cx - 20 : ele(k).Block1Y = suComp(k).Cy - 15
+            ele(k).Block2X = suComp(k).Cx + 20 : ele(k).Block2Y = suComp(k).Cy + 15
+        End If
+        penSet = New Pen(suComp(k).ColorSymbol, 2)
+        myBuffer.Graphics.DrawRectangle(penSet, Math.Min(ele(k).Block1X, ele(k).Block2X), Math.Min(ele(k).Block1Y, ele(k).Block2Y),
+                                        Abs(ele(k).Block2X - ele(k).Block1X), Abs(ele(k).Block2Y - ele(k).Block1Y))
+        suComp(k).C1x = ele(k).Block1X : suComp(k).C1y = (ele(k).Block1Y + ele(k).Block2Y) / 2
+        suComp(k).C2x = ele(k).Block2X : suComp(k).C2y = suComp(k).C1y
+        PlotLineEle2Node(2)
+        P(0) = New Point(-20, 0) : P(1) = New Point(20, 0)
+        PlotCompLabel(0, 1, 0)
+    End Sub
+
     Private Sub PlotCompRotation(ByVal PNo As Integer, ByVal Cx As Single, ByVal Cy As Single, ByVal Rdeg As Double)
         ' Rdeg arrives in degrees. With screen Y pointing down, Rdeg = 90 maps (1, 0) to (0, -1),
         ' so shapes turn counterclockwise on screen.

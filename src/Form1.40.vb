@@ -193,13 +193,13 @@ Line99:
         AllPlot()
     End Sub
 
-    Private Sub Form1_Move(sender As Object, e As System.EventArgs)
+    Private Sub Form1_Move(sender As Object, e As System.EventArgs) Handles Me.Move
         ' Moves before the form has been activated are ignored. Resize does not have this check.
         If Not PlotDeclare.PlotInf.AfterActivated Then Exit Sub
         AllPlotSetUp()
         AllPlot()
     End Sub
-    Private Sub Form1_Resize(sender As Object, e As System.EventArgs)
+    Private Sub Form1_Resize(sender As Object, e As System.EventArgs) Handles Me.Resize
         AllPlotSetUp()
         AllPlot()
 

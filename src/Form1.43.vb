@@ -196,19 +196,19 @@ Partial Public Class Form1
 
         ' A Flag not listed here leaves ww unchanged, with no samples built.
         Select Case ww.Flag
-            Case WaveFlag.fullWaveRectifiedSine
+            Case WaveFunction.fullWaveRectifiedSine
                 discretefullWaveRectifiedSine(ww)
-            Case WaveFlag.HalfWaveRectifiedSine
+            Case WaveFunction.HalfWaveRectifiedSine
                 discreteHalfWaveRectifiedSine(ww)
-            Case WaveFlag.RectangularPulseTrain
+            Case WaveFunction.RectangularPulseTrain
                 discreteRectangularPulseTrain(ww)
-            Case WaveFlag.SawtoothWave1
+            Case WaveFunction.SawtoothWave1
                 discreteSawtoothWave1(ww)
-            Case WaveFlag.SawtoothWave
+            Case WaveFunction.SawtoothWave
                 discreteSawtoothWave(ww)
-            Case WaveFlag.SquareWave
+            Case WaveFunction.SquareWave
                 discreteSquareWave(ww)
-            Case WaveFlag.TriangularWave
+            Case WaveFunction.TriangularWave
                 discreteTriangularWave(ww)
         End Select
     End Sub
@@ -360,3 +360,8 @@ Partial Public Class Form1
     End Sub
 
 End Class
+
+Namespace PlotFunction
+    ''' <summary>The integrand that SimpsonTestToolStripMenuItem_Click samples.</summary>
+    Friend Delegate Function simpson(ByVal x As Double) As Double
+End Namespace

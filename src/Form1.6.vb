@@ -241,6 +241,47 @@ Partial Public Class Form1
 
     End Sub
 
+    ''' <summary>
+    ''' Stores sweep point i of every Bode entry: the frequency as given (Hz for SweepF, rad/s for
+    ''' SweepW), H = up / down and its phase in degrees. The last point unwraps the phase and,
+    ''' with MARGIN, estimates the margins from the samples.
+    ''' </summary>
+    Private Sub comTransferFunctionBode(ByVal i As Integer, ByVal xFreq As Double)
+        For k As Integer = 0 To BodeNo
+            Bode(k).xFreq(i) = xFreq
+            Bode(k).yHcom(i) = comGetVorIinFdomain(Bode(k).UpString) / comGetVorIinFdomain(Bode(k).DownString)
+            Bode(k).yHcomPhase(i) = Bode(k).yHcom(i).Phase / deg2pi
+            If i = Bode(k).yHcom.Length - 1 Then
+                comHsSweep2Phase(Bode(k))
+                If Bode(k).Margin Then comBodeMargin(Bode(k))
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Wgc and PM where |H| passes 1, Wpc and GM (dB) where the phase passes -180, each read
+    ''' between the two samples around the crossing; infinity when there is none.
+    ''' </summary>
+    Private Sub comBodeMargin(ByRef bode As BodeXY)
+        Dim r As Double
+        bode.Wgc = Double.PositiveInfinity : bode.PM = Double.PositiveInfinity
+        bode.Wpc = Double.PositiveInfinity : bode.GM = Double.PositiveInfinity
+        For j As Integer = 0 To bode.xFreq.Length - 2
+            Dim m0 As Double = bode.yHcom(j).Magnitude, m1 As Double = bode.yHcom(j + 1).Magnitude
+            If Double.IsInfinity(bode.Wgc) And (m0 - 1) * (m1 - 1) <= 0 And m0 <> m1 Then
+                r = (1 - m0) / (m1 - m0)
+                bode.Wgc = bode.xFreq(j) + r * (bode.xFreq(j + 1) - bode.xFreq(j))
+                bode.PM = 180 + bode.yHcomPhase(j) + r * (bode.yHcomPhase(j + 1) - bode.yHcomPhase(j))
+            End If
+            Dim p0 As Double = bode.yHcomPhase(j), p1 As Double = bode.yHcomPhase(j + 1)
+            If Double.IsInfinity(bode.Wpc) And (p0 + 180) * (p1 + 180) <= 0 And p0 <> p1 Then
+                r = (-180 - p0) / (p1 - p0)
+                bode.Wpc = bode.xFreq(j) + r * (bode.xFreq(j + 1) - bode.xFreq(j))
+                bode.GM = -20 * Log10(m0 + r * (m1 - m0))
+            End If
+        Next
+    End Sub
+
     Public Function Rec2Polar(ByVal number As Complex32) As String
         Rec2Polar = V2StrAdj7(number.Magnitude)
         Dim th As Double = number.Phase / deg2pi

@@ -391,7 +391,7 @@ Partial Public Class Form1
     Private myBuffer As BufferedGraphics
     Private penSet As Pen
     Private BrushSet As Brush
-    Private fontFamily As FontFamily
+    Private fontFamily As FontFamily = New FontFamily("Consolas")
     Private FontSu As Font
     Private Sp As Point
     Private AllScale As Single   'グラフ全体の倍率pixel/unit
@@ -423,7 +423,7 @@ Partial Public Class Form1
     Private LsA As NDPolynomial(,)
     Private Lsb As NDPolynomial()
     Private Lsx As NDPolynomial()
-    Private Empty As Complex32
+    Private Empty As Complex32 = New Complex32(EmptySingle, EmptySingle)
     Private NDPEmpty As NDPolynomial
     Private tempNDP As NDPolynomial
     Private tempIL As InverseLaplace

@@ -9,7 +9,7 @@ Module Module2
     ''' Wraps the given coefficients in a Math.NET Polynomial, constant term first, so pod2p(1,
     ''' 2) is 1 + 2x.
     ''' </summary>
-    Public Function pod2p(ByVal ParamArray d() As Double) As Polynomial
+    Public Function pod2p(ByVal ParamArray d() As Double) As MathNet.Numerics.Polynomial
         pod2p = New MathNet.Numerics.Polynomial(d)
     End Function
 

@@ -172,6 +172,10 @@ Module SuDeclare
         Gflag           '12
         Tflag           '13
         Iflag           '14
+        none
+        Zin
+        GainCurrent
+        pp875
     End Enum
 
     '結果旗號

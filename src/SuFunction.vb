@@ -26,6 +26,21 @@ Partial Friend Module SuFunction
         comRIdecode(s, comRIdecode)
     End Function
 
+    ''' <summary>
+    ''' Reads a value text such as "3+j4", "j20k", "-j5", "2k" or "1k-j500" into c: the imaginary
+    ''' part is the one marked with j, each part is read by String2Value, and a bare j is 1.
+    ''' </summary>
+    Public Sub comRIdecode(ByVal s As String, ByRef c As Complex32)
+        s = s.Replace(" ", "")
+        Dim jAt As Integer = s.IndexOfAny({"j"c, "J"c})
+        If jAt < 0 Then c = New Complex32(String2Value(s), 0) : Exit Sub
+        Dim signAt As Integer = jAt - 1
+        Dim imag As Double = 1
+        If s.Length > jAt + 1 Then imag = String2Value(s.Substring(jAt + 1))
+        If signAt >= 0 AndAlso s(signAt) = "-"c Then imag = -imag
+        c = New Complex32(String2Value(s.Substring(0, Math.Max(signAt, 0))), imag)
+    End Sub
+
     Public Sub PrintVector(ByVal a() As Double, ByVal s As String)
         Dim i As Integer
         Dim n As Integer = a.Length - 1

@@ -321,10 +321,10 @@ s3:
         ' Only zero versus nonzero is compared, so a slot holding 5 matches a pattern flag of 1.
         If LaplaceCheckExclusive(vd(LMode.d), d) Then Return False
         If LaplaceCheckExclusive(vd(LMode.u), u) Then Return False
-        If LaplaceCheckExclusive(vd(LMode.e), e) Then Return False
+        If LaplaceCheckExclusive(vd(LMode.exp), e) Then Return False
         If LaplaceCheckExclusive(vd(LMode.t), t) Then Return False
-        If LaplaceCheckExclusive(vd(LMode.cos), cos) Then Return False
-        If LaplaceCheckExclusive(vd(LMode.sin), sin) Then Return False
+        If LaplaceCheckExclusive(vd(LMode.cosWt), cos) Then Return False
+        If LaplaceCheckExclusive(vd(LMode.sinWt), sin) Then Return False
         Return True
     End Function
     ''' <summary>
@@ -336,8 +336,8 @@ s3:
         Dim TempPoly1, TempPoly2, TempPoly3 As Polynomial
         Dim i, k As Integer, tempND As NDPolynomial, j As Integer
         Dim temp1() As Double
-        Debug.Print("xxx d= " + vd(LMode.d).ToString() + "  u= " + vd(LMode.u).ToString() + "  e= " + vd(LMode.e).ToString + " t= " + vd(LMode.t).ToString + _
-                    "  cos= " + vd(LMode.cos).ToString + "  sin= " + vd(LMode.sin).ToString)
+        Debug.Print("xxx d= " + vd(LMode.d).ToString() + "  u= " + vd(LMode.u).ToString() + "  e= " + vd(LMode.exp).ToString + " t= " + vd(LMode.t).ToString + _
+                    "  cos= " + vd(LMode.cosWt).ToString + "  sin= " + vd(LMode.sinWt).ToString)
         If LaplaceCheckSourceMode(vd, 1, 0, 0, 0, 0, 0) Then Return New NDPolynomial(vd(0), "1", "1") 'd(t)
         If LaplaceCheckSourceMode(vd, 0, 1, 0, 0, 0, 0) Then Return New NDPolynomial(vd(0), "1", "1,0") 'c u(t)
 
@@ -363,43 +363,43 @@ s3:
         ' Coefficient arrays here are read highest power first, so {1, -e} is s - e and {1, -2e,
         ' e^2 + w^2} is (s - e)^2 + w^2, the denominator shared by e^(e t)·sin(w t) and e^(e
         ' t)·cos(w t).
-        If Not vd(LMode.e) = 0 Then
+        If Not vd(LMode.exp) = 0 Then
 
-            If Not vd(LMode.sin) = 0 Then
+            If Not vd(LMode.sinWt) = 0 Then
                 k1 = vd(0)
                 ReDim temp1(0)
-                temp1(0) = vd(LMode.sin)
+                temp1(0) = vd(LMode.sinWt)
                 TempPoly1 = New Polynomial(temp1)
                 ReDim temp1(2)
                 temp1(0) = 1
-                temp1(1) = -2 * vd(LMode.e)
-                temp1(2) = vd(LMode.e) ^ 2 + vd(LMode.sin) ^ 2
+                temp1(1) = -2 * vd(LMode.exp)
+                temp1(2) = vd(LMode.exp) ^ 2 + vd(LMode.sinWt) ^ 2
                 TempPoly2 = New Polynomial(temp1)
                 Return New NDPolynomial(k1, TempPoly1, TempPoly2)
-            ElseIf Not vd(LMode.cos) = 0 Then
+            ElseIf Not vd(LMode.cosWt) = 0 Then
                 k1 = vd(0)
                 ReDim temp1(1)
                 temp1(0) = 1
-                temp1(1) = -vd(LMode.e)
+                temp1(1) = -vd(LMode.exp)
                 TempPoly1 = New Polynomial(temp1)
                 ReDim temp1(2)
                 temp1(0) = 1
-                temp1(1) = -2 * vd(LMode.e)
-                temp1(2) = vd(LMode.e) ^ 2 + vd(LMode.cos) ^ 2
+                temp1(1) = -2 * vd(LMode.exp)
+                temp1(2) = vd(LMode.exp) ^ 2 + vd(LMode.cosWt) ^ 2
                 TempPoly2 = New Polynomial(temp1)
                 Return New NDPolynomial(k1, TempPoly1, TempPoly2)
 
             ElseIf vd(LMode.t) = 0 Then
                 ReDim temp1(1)
                 temp1(0) = 1
-                temp1(1) = -vd(LMode.e)
+                temp1(1) = -vd(LMode.exp)
                 TempPoly2 = New Polynomial(temp1)
                 Return New NDPolynomial(vd(0), "1", TempPoly2)
             Else
                 Debug.Print("444 LaplaceSource2Laplace   vd(LMode.c)== " + vd(0).ToString())
                 ReDim temp1(1)
                 temp1(0) = 1
-                temp1(1) = -vd(LMode.e)
+                temp1(1) = -vd(LMode.exp)
                 TempPoly1 = New Polynomial(temp1)
                 TempPoly2 = TempPoly1
                 k1 = 1
@@ -422,24 +422,24 @@ s3:
                 Return New NDPolynomial(k1, TempPoly3, TempPoly2)
             End If
         Else
-            If Not vd(LMode.sin) = 0 Then           '  it is for the sine cosine 
+            If Not vd(LMode.sinWt) = 0 Then           '  it is for the sine cosine 
                 k1 = vd(0)
                 If vd(6) = 0 Then
                     ReDim temp1(0)
-                    temp1(0) = vd(LMode.sin)
+                    temp1(0) = vd(LMode.sinWt)
                     TempPoly1 = New Polynomial(temp1)
                 Else
                     ReDim temp1(1)
                     ' With a phase p in slot 6, sin(w t + p) transforms to (sin p·s + w cos
                     ' p)/(s^2 + w^2). p is scaled by deg2pi before the trig calls.
                     temp1(0) = Math.Sin(vd(6) * deg2pi)
-                    temp1(1) = vd(LMode.sin) * Math.Cos(vd(6) * deg2pi)
+                    temp1(1) = vd(LMode.sinWt) * Math.Cos(vd(6) * deg2pi)
                     TempPoly1 = New Polynomial(temp1)
                 End If
                 ReDim temp1(2)
                 temp1(0) = 1
                 temp1(1) = 0
-                temp1(2) = vd(LMode.sin) ^ 2
+                temp1(2) = vd(LMode.sinWt) ^ 2
                 TempPoly2 = New Polynomial(temp1)
                 tempND = New NDPolynomial(k1, TempPoly1, TempPoly2)
                 ' Multiplying by t^n is done by differentiating the transform n times and flipping
@@ -454,7 +454,7 @@ s3:
                 End If
 
                 LaplaceSource2Laplace = tempND
-            ElseIf Not vd(LMode.cos) = 0 Then           'it is for the cos 
+            ElseIf Not vd(LMode.cosWt) = 0 Then           'it is for the cos 
                 k1 = vd(0)
                 If vd(8) = 0 Then
                     ReDim temp1(1)
@@ -466,13 +466,13 @@ s3:
                     ' With a phase p in slot 8, cos(w t + p) transforms to (cos p·s - w sin
                     ' p)/(s^2 + w^2).
                     temp1(0) = Math.Cos(vd(8) * deg2pi)
-                    temp1(1) = -vd(LMode.cos) * Math.Sin(vd(8) * deg2pi)
+                    temp1(1) = -vd(LMode.cosWt) * Math.Sin(vd(8) * deg2pi)
                     TempPoly1 = New Polynomial(temp1)
                 End If
                 ReDim temp1(2)
                 temp1(0) = 1
                 temp1(1) = 0
-                temp1(2) = vd(LMode.cos) ^ 2
+                temp1(2) = vd(LMode.cosWt) ^ 2
                 TempPoly2 = New Polynomial(temp1)
                 Dim tempND1 As NDPolynomial = New NDPolynomial(k1, TempPoly1, TempPoly2)
                 If Not vd(LMode.t) = 0 Then
@@ -520,55 +520,55 @@ s3:
         Dim TempPoly1, TempPoly2, TempPoly3 As Polynomial
         Dim i, k As Integer, tempND As NDPolynomial, j As Integer
         Dim temp1() As Double
-        Debug.Print("d= " + vd(LMode.d).ToString() + "  u= " + vd(LMode.u).ToString() + "  e= " + vd(LMode.e).ToString + " t= " + vd(LMode.t).ToString + _
-                    "  cos= " + vd(LMode.cos).ToString + "  sin= " + vd(LMode.sin).ToString)
+        Debug.Print("d= " + vd(LMode.d).ToString() + "  u= " + vd(LMode.u).ToString() + "  e= " + vd(LMode.exp).ToString + " t= " + vd(LMode.t).ToString + _
+                    "  cos= " + vd(LMode.cosWt).ToString + "  sin= " + vd(LMode.sinWt).ToString)
         If vd(LMode.d) = 1 Then Return New NDPolynomial(vd(0), "1", "1") 'd(t)
-        If vd(LMode.u) = 1 And vd(LMode.e) = 0 Then Return New NDPolynomial(vd(0), "1", "1,0") 'c u(t)
-        If vd(LMode.u) = 0 And vd(LMode.e) = 0 And vd(LMode.t) = 0 Then
-            If vd(LMode.cos) = 0 And vd(LMode.sin) = 0 Then
+        If vd(LMode.u) = 1 And vd(LMode.exp) = 0 Then Return New NDPolynomial(vd(0), "1", "1,0") 'c u(t)
+        If vd(LMode.u) = 0 And vd(LMode.exp) = 0 And vd(LMode.t) = 0 Then
+            If vd(LMode.cosWt) = 0 And vd(LMode.sinWt) = 0 Then
                 TimeMarkFlag = True
                 Return New NDPolynomial(vd(0), "1", "1,0")  'u(t)
             End If
 
         End If
         Debug.Print("22 LaplaceSource2Laplace   vd(LMode.c)== " + vd(0).ToString())
-        If Not vd(LMode.e) = 0 Then
+        If Not vd(LMode.exp) = 0 Then
             Debug.Print("333 LaplaceSource2Laplace   vd(LMode.c)== " + vd(0).ToString())
-            If Not vd(LMode.sin) = 0 Then
+            If Not vd(LMode.sinWt) = 0 Then
                 k1 = vd(0)
                 ReDim temp1(0)
-                temp1(0) = vd(LMode.sin)
+                temp1(0) = vd(LMode.sinWt)
                 TempPoly1 = New Polynomial(temp1)
                 ReDim temp1(2)
                 temp1(0) = 1
-                temp1(1) = -2 * vd(LMode.e)
-                temp1(2) = vd(LMode.e) ^ 2 + vd(LMode.sin) ^ 2
+                temp1(1) = -2 * vd(LMode.exp)
+                temp1(2) = vd(LMode.exp) ^ 2 + vd(LMode.sinWt) ^ 2
                 TempPoly2 = New Polynomial(temp1)
                 Return New NDPolynomial(k1, TempPoly1, TempPoly2)
-            ElseIf Not vd(LMode.cos) = 0 Then
+            ElseIf Not vd(LMode.cosWt) = 0 Then
                 k1 = vd(0)
                 ReDim temp1(1)
                 temp1(0) = 1
-                temp1(1) = -vd(LMode.e)
+                temp1(1) = -vd(LMode.exp)
                 TempPoly1 = New Polynomial(temp1)
                 ReDim temp1(2)
                 temp1(0) = 1
-                temp1(1) = -2 * vd(LMode.e)
-                temp1(2) = vd(LMode.e) ^ 2 + vd(LMode.cos) ^ 2
+                temp1(1) = -2 * vd(LMode.exp)
+                temp1(2) = vd(LMode.exp) ^ 2 + vd(LMode.cosWt) ^ 2
                 TempPoly2 = New Polynomial(temp1)
                 Return New NDPolynomial(k1, TempPoly1, TempPoly2)
 
             ElseIf vd(LMode.t) = 0 Then
                 ReDim temp1(1)
                 temp1(0) = 1
-                temp1(1) = -vd(LMode.e)
+                temp1(1) = -vd(LMode.exp)
                 TempPoly2 = New Polynomial(temp1)
                 Return New NDPolynomial(vd(0), "1", TempPoly2)
             Else
                 Debug.Print("444 LaplaceSource2Laplace   vd(LMode.c)== " + vd(0).ToString())
                 ReDim temp1(1)
                 temp1(0) = 1
-                temp1(1) = -vd(LMode.e)
+                temp1(1) = -vd(LMode.exp)
                 TempPoly1 = New Polynomial(temp1)
                 TempPoly2 = TempPoly1
                 k1 = 1
@@ -588,25 +588,25 @@ s3:
                 Return New NDPolynomial(k1, TempPoly3, TempPoly2)
             End If
         Else
-            If Not vd(LMode.sin) = 0 Then           '  it is for the sine cosine 
+            If Not vd(LMode.sinWt) = 0 Then           '  it is for the sine cosine 
                 k1 = vd(0)
                 If vd(6) = 0 Then
                     ReDim temp1(0)
-                    temp1(0) = vd(LMode.sin)
+                    temp1(0) = vd(LMode.sinWt)
                     TempPoly1 = New Polynomial(temp1)
                 Else
                     ReDim temp1(1)
                     temp1(0) = Math.Sin(vd(6) * deg2pi)
-                    temp1(1) = vd(LMode.sin) * Math.Cos(vd(6) * deg2pi)
+                    temp1(1) = vd(LMode.sinWt) * Math.Cos(vd(6) * deg2pi)
                     TempPoly1 = New Polynomial(temp1)
                 End If
                 ReDim temp1(2)
                 temp1(0) = 1
                 temp1(1) = 0
-                temp1(2) = vd(LMode.sin) ^ 2
+                temp1(2) = vd(LMode.sinWt) ^ 2
                 TempPoly2 = New Polynomial(temp1)
                 Return New NDPolynomial(k1, TempPoly1, TempPoly2)
-            ElseIf Not vd(LMode.cos) = 0 Then           'it is for the cos 
+            ElseIf Not vd(LMode.cosWt) = 0 Then           'it is for the cos 
                 k1 = vd(0)
                 If vd(8) = 0 Then
                     ReDim temp1(1)
@@ -616,13 +616,13 @@ s3:
                 Else
                     ReDim temp1(1)
                     temp1(0) = Math.Cos(vd(8) * deg2pi)
-                    temp1(1) = -vd(LMode.cos) * Math.Sin(vd(8) * deg2pi)
+                    temp1(1) = -vd(LMode.cosWt) * Math.Sin(vd(8) * deg2pi)
                     TempPoly1 = New Polynomial(temp1)
                 End If
                 ReDim temp1(2)
                 temp1(0) = 1
                 temp1(1) = 0
-                temp1(2) = vd(LMode.cos) ^ 2
+                temp1(2) = vd(LMode.cosWt) ^ 2
                 TempPoly2 = New Polynomial(temp1)
                 Return New NDPolynomial(k1, TempPoly1, TempPoly2)
             Else
