@@ -29,11 +29,11 @@ Partial Public Class Form1
                         ' example, 5 V and 2 V across 1000 ohm adds 0.003.
                         ele(i).Current = ele(i).Current + (Node(nodei1).Voltage - Node(nodei2).Voltage) / ele(j).Value
                     ElseIf name = "dcI" Then
-                        ele(i).Current = ele(i).Current - ele(j).Value
+                        ele(i).Current = ele(i).Current + ele(j).Value
                     ElseIf name = "Cccs" Then
-                        ele(i).Current = ele(i).Current - ele(j).Current
+                        ele(i).Current = ele(i).Current + ele(j).Current
                     ElseIf name = "Vccs" Then
-                        ele(i).Current = ele(i).Current - ele(j).Current
+                        ele(i).Current = ele(i).Current + ele(j).Current
                     ElseIf name = "Ccvs" OrElse name = "Vcvs" OrElse name = "dcV" Then
                         ' A voltage-type neighbour whose current is still 0 counts as unknown. The
                         ' result is set to 0 and the sum abandoned, so
@@ -53,11 +53,11 @@ Partial Public Class Form1
                         nodei2 = Label2NoNode(ele(j).L2)
                         ele(i).Current = ele(i).Current + (Node(nodei2).Voltage - Node(nodei1).Voltage) / ele(j).Value
                     ElseIf name = "dcI" Then
-                        ele(i).Current = ele(i).Current + ele(j).Value
+                        ele(i).Current = ele(i).Current - ele(j).Value
                     ElseIf name = "Cccs" Then
-                        ele(i).Current = ele(i).Current + ele(j).Current
+                        ele(i).Current = ele(i).Current - ele(j).Current
                     ElseIf name = "Vccs" Then
-                        ele(i).Current = ele(i).Current + ele(j).Current
+                        ele(i).Current = ele(i).Current - ele(j).Current
                     ElseIf name = "Ccvs" OrElse name = "Vcvs" OrElse name = "dcV" Then
                         If ele(j).Current = 0 Then
                             ele(i).Current = 0

@@ -207,10 +207,9 @@ Partial Public Class Form1
                     ele(j).Power = ele(j).Current * ele(j).pnpVbe
 
                 Case "VCCS"
-                    ' The VCCS current is Value times the drop between its own L1 and L2 nodes,
-                    ' and it overwrites any solved Current.
+                    ' The VCCS current, Value times the controlling voltage, was set with the
+                    ' other currents; the drop is across its own L1 and L2 nodes.
                     ele(j).VDrop = Node(Label2NoNode(ele(j).L1)).Voltage - Node(Label2NoNode(ele(j).L2)).Voltage
-                    ele(j).Current = ele(j).VDrop * ele(j).Value
                     ele(j).Power = ele(j).Current * ele(j).VDrop
 
 

@@ -264,12 +264,15 @@ Partial Public Class Form1
                 Debug.Print("dcCccs current = " + CStr(ele(i).Current))
             End If
             If ele(i).Name = "Vccs" Then
-                cccsNodeNo1 = Label2NoNode(ele(i).dcCccsLabel1)
-                cccsNodeNo2 = Label2NoNode(ele(i).dcCccsLabel2)
+                cccsNodeNo1 = Label2NoNode(ele(i).dcVccsLabel1)
+                cccsNodeNo2 = Label2NoNode(ele(i).dcVccsLabel2)
                 ele(i).Current = (Node(cccsNodeNo1).Voltage -
                                 Node(cccsNodeNo2).Voltage) * ele(i).Value
                 Debug.Print("dcVccs current = " + CStr(ele(i).Current))
             End If
+        Next
+        ' Voltage-type sources come last, once the currents their KCL sums read are all set.
+        For i = 0 To NoElement
             If ele(i).Name = "dcV" Or ele(i).Name = "Ccvs" Or ele(i).Name = "Vcvs" Then
                 ele(i).Current = 0.0
                 RealCalculateElementCurrentVSource1(i)
@@ -338,11 +341,11 @@ Partial Public Class Form1
                             NodeNo2 = Label2NoNode(ele(loop2).L2)
                             ele(i).Current = ele(i).Current - (Node(NodeNo1).Voltage - Node(NodeNo2).Voltage) / ele(loop2).Value
                         Case = "dcI"
-                            ele(i).Current = ele(i).Current + ele(loop2).Value
+                            ele(i).Current = ele(i).Current - ele(loop2).Value
                         Case = "Cccs"
-                            ele(i).Current = ele(i).Current + ele(loop2).Current
+                            ele(i).Current = ele(i).Current - ele(loop2).Current
                         Case = "Vccs"
-                            ele(i).Current = ele(i).Current + ele(loop2).Current
+                            ele(i).Current = ele(i).Current - ele(loop2).Current
                         Case = "Ccvs", "Vcvs", "dcV"
                             ' A neighbouring voltage source with zero current is treated as not
                             ' yet known. This source is then set to zero and the scan stops,
@@ -361,11 +364,11 @@ Partial Public Class Form1
                             NodeNo2 = Label2NoNode(ele(loop2).L2)
                             ele(i).Current = ele(i).Current - (Node(NodeNo2).Voltage - Node(NodeNo1).Voltage) / ele(loop2).Value
                         Case = "dcI"
-                            ele(i).Current = ele(i).Current - ele(loop2).Value
+                            ele(i).Current = ele(i).Current + ele(loop2).Value
                         Case = "Cccs"
-                            ele(i).Current = ele(i).Current - ele(loop2).Current
+                            ele(i).Current = ele(i).Current + ele(loop2).Current
                         Case = "Vccs"
-                            ele(i).Current = ele(i).Current - ele(loop2).Current
+                            ele(i).Current = ele(i).Current + ele(loop2).Current
                         ' Same rule as on the L1 side: a zero neighbour makes this source zero and
                         ' ends the scan.
                         Case = "Ccvs", "Vcvs", "dcV"
