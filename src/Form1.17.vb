@@ -159,7 +159,7 @@ Partial Public Class Form1
                 End If
                 ' Source current leaves CNo1 and enters CNo2, hence the opposite signs on b at the
                 ' two ends.
-                If SuDeclare.ele(i).Name = "acI" Or SuDeclare.ele(i).Name = "pI" Then
+                If SuDeclare.ele(i).Name = "acI" Or SuDeclare.ele(i).Name = "pI" Or SuDeclare.ele(i).Name = "dcI" Then
                     cb(row) -= SuDeclare.ele(i).ValueComplex32
                 End If
 
@@ -183,7 +183,7 @@ Partial Public Class Form1
                     cA(row, col) += 1 / SuDeclare.ele(i).ValueComplex32
                     comFillAb(row, SuDeclare.ele(i).CNo1, -1 / SuDeclare.ele(i).ValueComplex32, SuDeclare.Node(CNo2NoNode(SuDeclare.ele(i).CNo1)).VComplex32)
                 End If
-                If SuDeclare.ele(i).Name = "acI" Or SuDeclare.ele(i).Name = "pI" Then
+                If SuDeclare.ele(i).Name = "acI" Or SuDeclare.ele(i).Name = "pI" Or SuDeclare.ele(i).Name = "dcI" Then
                     cb(row) += SuDeclare.ele(i).ValueComplex32
                 End If
 
@@ -216,10 +216,11 @@ Partial Public Class Form1
             Select Case SuDeclare.ele(i).Name
                 Case "R", "L", "C", "Z", "dcI", "acI", "pI"
                     SuDeclare.ele(i).VDropComplex32 = SuDeclare.Node(Label2NoNode(SuDeclare.ele(i).L1)).VComplex32 - SuDeclare.Node(Label2NoNode(SuDeclare.ele(i).L2)).VComplex32
-                    ' S = V·conj(I)/2 for peak phasors, and RMS mode undoes the halving. V = 10
-                    ' and I = 2 in phase give 10 with peak values and 20 in RMS mode.
+                    ' S = V·conj(I)/2 for peak phasors; RMS mode and a dc pass (whose values are
+                    ' not peak phasors) undo the halving. V = 10 and I = 2 in phase give 10 with
+                    ' peak values and 20 in RMS mode.
                     SuDeclare.ele(i).PowerComplex32 = SuDeclare.ele(i).VDropComplex32 * SuDeclare.ele(i).CComplex32.Conjugate / 2
-                    If SuDeclare.simulate.RMS Then SuDeclare.ele(i).PowerComplex32 *= 2
+                    If SuDeclare.simulate.RMS Or SourceName = "dcV" Or SourceName = "dcI" Then SuDeclare.ele(i).PowerComplex32 *= 2
                     SuDeclare.ele(i).AveragePower = SuDeclare.ele(i).PowerComplex32.Real
                 Case "acV", "dcV", "pV"
                     SuDeclare.ele(i).VDropComplex32 = SuDeclare.ele(i).ValueComplex32
@@ -227,7 +228,7 @@ Partial Public Class Form1
                     ' Same formula with the sign flipped for voltage sources, whose drop is the
                     ' source value rather than a node difference.
                     SuDeclare.ele(i).PowerComplex32 = -SuDeclare.ele(i).VDropComplex32 * SuDeclare.ele(i).CComplex32.Conjugate / 2
-                    If SuDeclare.simulate.RMS Then SuDeclare.ele(i).PowerComplex32 *= 2
+                    If SuDeclare.simulate.RMS Or SourceName = "dcV" Or SourceName = "dcI" Then SuDeclare.ele(i).PowerComplex32 *= 2
                     SuDeclare.ele(i).AveragePower = SuDeclare.ele(i).PowerComplex32.Real
             End Select
         Next
@@ -299,7 +300,7 @@ Partial Public Class Form1
         For i = 0 To SuDeclare.NoElement
             If Not SuDeclare.ele(i).SuperNode Then Continue For
             Debug.Print("NoElement= " & SuDeclare.NoElement)
-            If SuDeclare.ele(i).Name = "acV" Or SuDeclare.ele(i).Name = "Vcvs" Or SuDeclare.ele(i).Name = "Ccvs" Or SuDeclare.ele(i).Name = "pV" Then
+            If SuDeclare.ele(i).Name = "acV" Or SuDeclare.ele(i).Name = "Vcvs" Or SuDeclare.ele(i).Name = "Ccvs" Or SuDeclare.ele(i).Name = "pV" Or SuDeclare.ele(i).Name = "dcV" Then
                 ' True starts a new supernode: the KCL of both ends is summed into SuperRow and
                 ' the constraint goes in row CNo2. False joins an earlier supernode: only the
                 ' unshared end col adds its KCL, and col's own row takes the constraint.
@@ -312,7 +313,7 @@ Partial Public Class Form1
                     end2 = col
                 End If
                 Select Case SuDeclare.ele(i).Name
-                    Case "acV", "pV"
+                    Case "acV", "pV", "dcV"
                         ' Constraint row V(CNo1) - V(CNo2) = source value. These cells and cb are
                         ' assigned, not added, so they overwrite what earlier fills put there.
                         cA(end2, SuDeclare.ele(i).CNo1) = 1 : cA(end2, SuDeclare.ele(i).CNo2) = -1

@@ -115,13 +115,13 @@ Partial Public Class Form1
         If ele(iVS).TheveninZ = 0 Then Exit Sub
         '*********************************************
         ele(iVS).PCComplex32 = ele(iVS).VthComplex32 / (ele(iVS).ZthComplex32 + ele(iVS).TheveninZ)
-        ele(iVS).PowerComplex32 = ele(iVS).PCComplex32 * ele(iVS).PCComplex32 * ele(iVS).TheveninZ
+        ele(iVS).PowerComplex32 = ele(iVS).PCComplex32 * ele(iVS).PCComplex32.Conjugate * ele(iVS).TheveninZ / 2
         Debug.Print("Resistor - Current - Power )")
         Debug.Print(ele(iVS).TheveninZ.ToString & "    " & ele(iVS).PCComplex32.ToString & "    " & ele(iVS).PowerComplex32.ToString)
     End Sub
     ''' <summary>
-    ''' Same as the phasor version for acV/acI/dcV/dcI circuits. The open-circuit solve runs at the
-    ''' first source's omega.
+    ''' Same as the phasor version for acV/acI/dcV/dcI circuits. Both solves run at the first
+    ''' source's omega.
     ''' </summary>
     Private Sub comNodeAnalysisThevenin()
         Dim j, i1, iVS, ii As Integer
@@ -204,10 +204,9 @@ Partial Public Class Form1
 
         ele(iVS).Name = "acV"
         ele(iVS).Value = 1.0#
-        ele(iVS).Omega = 1.0#
         ele(iVS).Phase = 0.0#
         SourceName = "acV"
-        Omega = 1.0#
+        Omega = ele(iVS).Omega
         Call comThevenin(iVS)
         ele(iVS).ZthComplex32 = ele(iVS).ValueComplex32 / ele(iVS).CComplex32
         ele(iVS).CnComplex32 = ele(iVS).VthComplex32 / ele(iVS).ZthComplex32
@@ -227,14 +226,14 @@ Partial Public Class Form1
             ele(j).Value = ele(j).ValueBack
         Next
         Call AllPlot()
-        ' A PZComplex32 of 0 means no load was given.
-        If ele(iVS).PZComplex32 = 0 Then Exit Sub
+        ' A TheveninZ of 0 means no load was given.
+        If ele(iVS).TheveninZ = 0 Then Exit Sub
 
         '*********************************************
-        ele(iVS).PCComplex32 = ele(iVS).ValueComplex32 / (ele(iVS).ZthComplex32 + ele(iVS).PZComplex32)
-        ele(iVS).PowerComplex32 = ele(iVS).PCComplex32 * ele(iVS).PCComplex32 * ele(iVS).PZComplex32
+        ele(iVS).PCComplex32 = ele(iVS).VthComplex32 / (ele(iVS).ZthComplex32 + ele(iVS).TheveninZ)
+        ele(iVS).PowerComplex32 = ele(iVS).PCComplex32 * ele(iVS).PCComplex32.Conjugate * ele(iVS).TheveninZ / 2
         Debug.Print("Resistor - Current - Power )")
-        Debug.Print(ele(iVS).PZComplex32.ToString & "    " & ele(iVS).PCComplex32.ToString & "    " & ele(iVS).PowerComplex32.ToString)
+        Debug.Print(ele(iVS).TheveninZ.ToString & "    " & ele(iVS).PCComplex32.ToString & "    " & ele(iVS).PowerComplex32.ToString)
     End Sub
     Private Function RecAndPolar(s As String, a As Complex32) As String
         RecAndPolar = s + "(" + NModify(a.Real) + ", " + NModify(a.Imaginary) + ") = " + Rec2Polar(a)

@@ -396,6 +396,15 @@ Partial Public Class Form1
                 PlotString(s.Trim, x, y, d, Color.Black)
                 FileText = FileText + s.Trim + V2StrAdj(Omega) & vbCrLf
 
+                ' The load's lines follow only when a load impedance is set.
+                If ele(PlotInf.TNo).TheveninZ <> 0 Then
+                    For Each s In {RecAndPolar("Impedance = ", ele(PlotInf.TNo).TheveninZ), RecAndPolar("Current = ", ele(PlotInf.TNo).PCComplex32), RecAndPolar("Complex power = ", ele(PlotInf.TNo).PowerComplex32)}
+                        y = y + d
+                        PlotString(s.Trim, x, y, d, Color.Black)
+                        FileText = FileText + s.Trim & vbCrLf
+                    Next
+                End If
+
                 ' The saved text is replaced, not appended, on each redraw.
                 FileResultText = FileText
                 ' This is the height used by the block. For a header plus six lines, y ends at

@@ -106,15 +106,19 @@ Module ParseElement
                 End If
 
             Case "Z"
-                simulate.phasor = True
+                ' Like M, an earlier AC source keeps phasor mode off.
+                If Not simulate.ac Then
+                    simulate.phasor = True
+                End If
                 W = Split(q(1), ",")
                 ele.Name = q(0)
                 ele.L1 = W(0)
                 ele.L2 = W(1)
                 W1 = q(2)
-                hhh = Split(W1, "|")
-                ' With "|", the value is amplitude and phase. Without it, comRIdecode decodes
-                ' the text as complex, and Value keeps only the real part.
+                hhh = Split(W1, ",")
+                ' "amp,phase" is the polar form, swapped to "amp|phase" for comDecodeAmpPhase.
+                ' Otherwise comRIdecode decodes the text as complex, and Value keeps only the real
+                ' part.
                 If hhh.Length = 2 Then
                     comDecodeAmpPhase(changePlotS(q(2)), ele)
                     ele.ValueComplex32 = com2Complex(ele.Value * Math.Cos(ele.Phase * deg2pi),
@@ -172,7 +176,7 @@ Module ParseElement
                 ele.CIn2 = W(2)
                 ele.COut2 = W(3)
                 temp = q(2)
-                tempAmp = Split(temp, "|")
+                tempAmp = Split(temp, ",")
                 If tempAmp.Length = 2 Then
                     comDecodeAmpPhase(changePlotS(q(2)), ele)
                     ele.ValueComplex32 = com2Complex(ele.Value * Math.Cos(ele.Phase * deg2pi),
