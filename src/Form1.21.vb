@@ -110,12 +110,16 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub LaplacePlotdata()
+    ''' <summary>
+    ''' Stores the PLOT traces over their whole range (unless the caller has stored them interval
+    ''' by interval already) and sweeps the BODE plots.
+    ''' </summary>
+    Private Sub LaplacePlotdata(Optional ByVal StoreTraces As Boolean = True)
 
         Dim i As Integer
 
 
-        If SuDeclare.xyTNo > -1 Then
+        If SuDeclare.xyTNo > -1 And StoreTraces Then
             For i = 0 To SuDeclare.xyTNo
                 If (SuDeclare.xyT(i).Type = "PLOTXY") Then
                     PlotXYTraceStoreData(SuDeclare.xyT(i), SuDeclare.xyT(i).tB, SuDeclare.xyT(i).tE)

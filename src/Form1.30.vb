@@ -394,9 +394,9 @@ Partial Public Class Form1
         Call LaplaceNodeAnalysisTimeSerialTimeMark(TimeNo, TimeMark)
         If xyTNo > -1 Then
             ' Only slot TimeNo + 1 is written, and TimeNo stays the same. The loop below reads
-            ' TimeMark(k + 1) as the end of the last interval, which this stretches to the plot's
-            ' x maximum.
-            If TimeMark(TimeNo) < xyT(0).nXmax Then TimeMark(TimeNo + 1) = xyT(0).nXmax
+            ' TimeMark(k + 1) as the end of the last interval, which this stretches to the trace's
+            ' end time, so each trace is stored once over its TRACET range.
+            If TimeMark(TimeNo) < xyT(0).tE Then TimeMark(TimeNo + 1) = xyT(0).tE
         End If
 
         Debug.Print(" TimeMarkNo===== " & TimeNo)
@@ -423,7 +423,8 @@ Partial Public Class Form1
             Call LaplaceElementRestore()
 
         Next k
-        Call LaplacePlotdata()
+        ' The traces were stored interval by interval above.
+        Call LaplacePlotdata(False)
         AllPlot()
     End Sub
 

@@ -360,15 +360,15 @@ Partial Public Class Form1
 
         b = Split(a.VIString, "|")
 
-        ' "V|n1|n2" takes node labels, with n2 defaulting to the node number in GroundBox, which
-        ' is not passed through Label2NoNode. "I|L1|L2|name|value" picks an element by both
+        ' "V|n1|n2" takes node labels, with n2 defaulting to the ground node in GroundBox.
+        ' "I|L1|L2|name|value" picks an element by both
         ' labels, then by name or name & "sI", and by value text.
         Select Case b(0).Trim.ToString
             Case "V"
 
                 Dim No1, N2 As Integer
                 No1 = Label2NoNode(CType(Val(b(1)), Integer))
-                N2 = CType(GroundBox.Text, Integer)
+                N2 = Label2NoNode(CType(GroundBox.Text, Integer))
                 If b.Length = 3 Then
                     N2 = Label2NoNode(CType(Val(b(2)), Integer))
                 End If

@@ -551,6 +551,8 @@ gotType:
                 Next
             End If
 
+            ' Room for every sample and the 721-point arc about each pole on the jω axis.
+            ReDim Rdata(OmegaStep + 1 + (PoJOmegaNo + 2) * 721, 1)
             FlagInsertNearPole = False
             For k = 0 To OmegaStep
                 If (PoJOmegaNo = -1) Then

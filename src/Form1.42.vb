@@ -226,10 +226,9 @@ Partial Public Class Form1
                         FormText = FormText & " == Superposition"
                         Exit Sub
                     End If
-                    ' Selected runs the same individual-source routine as superposition; only the
-                    ' caption differs.
+                    ' Selected solves with the sources marked SELECTED alone.
                     If simulate.selected Then
-                        Call LaplaceNodeAnalysisIndividualSource()
+                        Call LaplaceNodeAnalysisSelectedSource()
                         FormText = FormText & " == selected"
                         Exit Sub
                     End If

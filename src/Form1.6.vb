@@ -36,7 +36,9 @@ Partial Public Class Form1
                 ss = Split(parts(i), "|")
                 Select Case ss(0).Trim.ToString
                     Case "V"
-                        VI(i) = Node(Label2NoNode(ss(1))).VLs - Node(Label2NoNode(ss(2))).VLs
+                        ' One node is a voltage to ground.
+                        VI(i) = Node(Label2NoNode(ss(1))).VLs
+                        If ss.Length > 2 Then VI(i) = VI(i) - Node(Label2NoNode(ss(2))).VLs
                     Case "I"
                         For j As Integer = 0 To NoElement
                             ' All four fields must match. There is no Exit For, so when several
@@ -78,11 +80,15 @@ Partial Public Class Form1
             ' Only the tag is upper-cased. Element name and value are compared exactly as written.
             Select Case parts(0).Trim.ToUpper
                 Case "V"
+                    ' "V|a" is node a's voltage to ground, "V|a|b" the difference a minus b.
                     v = Node(Label2NoNode(parts(1))).VLs
-                    i = Node(Label2NoNode(parts(2))).VLs
                     v.ImproperFraction()
-                    i.ImproperFraction()
-                    VI = v - i
+                    VI = v
+                    If parts.Length > 2 Then
+                        i = Node(Label2NoNode(parts(2))).VLs
+                        i.ImproperFraction()
+                        VI = v - i
+                    End If
                 Case "I"
                     For j As Integer = 0 To NoElement
                         ' The first element whose nodes, name and value text all match is used.

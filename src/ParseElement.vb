@@ -498,7 +498,8 @@ Module ParseElement
                     ErrorFlagParse = True
                     Exit Sub
                 End If
-                temp = changePlotS(q(1).ToUpper)
+                ' The element's name and value stay as written, as the readers compare them.
+                temp = changePlotS(q(1))
                 ' Text before "/" is the output and text after it is the input. Without "/",
                 ' DownString stays empty.
                 W = Split(temp, "/")
@@ -552,11 +553,11 @@ Module ParseElement
                     HsVariable(HsNo, 1) = tempV(1)
                     TimeDef = LaplaceSourceM(tempV(1))
                     Td = TimeDef.Coeffieients2String
-                    ' Coefficient text "x*y" is rewritten as "(x)y". With more than one "*",
-                    ' only the first part is kept.
+                    ' Coefficient text "x*y" is rewritten as "(x)*y", the form NDPolynomial
+                    ' reads. With more than one "*", only the first part is kept.
                     tempS = Split(Td, "*")
                     Td = tempS(0)
-                    If tempS.Length = 2 Then Td = "(" & Td.Trim & ")" & tempS(1)
+                    If tempS.Length = 2 Then Td = "(" & Td.Trim & ")*" & tempS(1)
                     HsVariable(HsNo, 2) = Td
                 End If
                 ' q(2) always sets columns 1 and 2, replacing any values set from the "=" form
@@ -565,7 +566,7 @@ Module ParseElement
                 Hd = LaplaceSourceM(q(2)).Coeffieients2String
                 tempS = Split(Hd, "*")
                 Td = tempS(0)
-                If tempS.Length = 2 Then Td = "(" & Td.Trim & ")" & tempS(1)
+                If tempS.Length = 2 Then Td = "(" & Td.Trim & ")*" & tempS(1)
                 HsVariable(HsNo, 2) = Td
 
 
@@ -656,7 +657,7 @@ Module ParseElement
                 Td = TimeDef.Coeffieients2String
                 tempS = Split(Td, "*")
                 Td = tempS(0)
-                If tempS.Length = 2 Then Td = "(" & Td.Trim & ")" & tempS(1)
+                If tempS.Length = 2 Then Td = "(" & Td.Trim & ")*" & tempS(1)
                 HsVariable(HsNo, 2) = Td
                 Ht = New InverseLaplace(TimeDef)
                 HsVariable(HsNo, 1) = Ht.TimeDomainString
