@@ -204,6 +204,9 @@ Partial Public Class Form1
             Exit Sub
         End If
         PlotInf.Sp = SuPicture.PointToClient(Control.MousePosition)
+        ' Scaled back by zoomfactor, as on the press, into the space the drawing uses.
+        PlotInf.Sp.X = CInt(PlotInf.Sp.X / zoomfactor)
+        PlotInf.Sp.Y = CInt(PlotInf.Sp.Y / zoomfactor)
         If e.Button = Windows.Forms.MouseButtons.Right Then
             If xyTNo > -1 Then
                 For i = 0 To xyTNo
@@ -370,8 +373,6 @@ Partial Public Class Form1
         ' Only a segment within 5 of the press is taken, and dMin shrinks so the closest one wins.
         Dim dMin As Double = 5
         Sp = PlotInf.Sp
-        Sp.X = CInt(Sp.X / zoomfactor)
-        Sp.Y = CInt(Sp.Y / zoomfactor)
         Dim px1, px2, py1, py2 As Double
         Dim i As Integer
         Dim c1(), c2(), xs(), ys() As String
@@ -520,9 +521,9 @@ Partial Public Class Form1
                 x1 = Split(PlotNode(i).x, ",")
                 y1 = Split(PlotNode(i).y, ",")
                 For ix = 0 To PlotNode(i).ConnNo
-                    ' Stored node coordinates are scaled by zoomfactor for the hit test and
-                    ' written back divided by it.
-                    d1 = Sqrt((Sp.X - CDbl(x1(ix)) * zoomfactor) ^ 2 + (Sp.Y - CDbl(y1(ix)) * zoomfactor) ^ 2)
+                    ' Sp and the stored node coordinates are both unzoomed, as the drawing's
+                    ' zoom transform expects.
+                    d1 = Sqrt((Sp.X - CDbl(x1(ix))) ^ 2 + (Sp.Y - CDbl(y1(ix))) ^ 2)
                     ' There is no early exit: dMin shrinks, so the nearest point within circleR
                     ' wins, and AllPlot may run once per closer hit.
                     If d1 <= dMin Then
@@ -538,8 +539,8 @@ Partial Public Class Form1
             If PlotInf.FocusNode Then
                 nx = Split(PlotNode(PlotInf.Node).x, ",")
                 ny = Split(PlotNode(PlotInf.Node).y, ",")
-                nx(PlotInf.NodeiNo) = CStr(Sp.X / zoomfactor)
-                ny(PlotInf.NodeiNo) = CStr(Sp.Y / zoomfactor)
+                nx(PlotInf.NodeiNo) = CStr(Sp.X)
+                ny(PlotInf.NodeiNo) = CStr(Sp.Y)
                 sx = Str(nx(0))
                 sy = Str(ny(0))
                 If nx.Length > 1 Then

@@ -465,6 +465,8 @@ Line99:
 
         OpenFileDialog1.InitialDirectory = CurDir()
         FullPath = (CurDir() & "\" & filename & ".txt")
+        ' Save File writes PathFile, so it must name the new file too, as Open File does.
+        PathFile = FullPath
         Debug.Print("fullpath= " & FullPath)
 
         Dim fs As System.IO.FileStream

@@ -1,3 +1,5 @@
+Imports System.Drawing
+Imports System.Reflection
 Imports System.Threading
 Imports MathNetNumeric
 
@@ -29,20 +31,39 @@ Public Module UI
     End Function
 
     ''' <summary>
-    ''' Writes the netlist as a one-circuit file, opens it with File > Open, chooses it in the
-    ''' combo box and runs Analysis > Analysis/Simulate. Returns what 9999Result.txt then holds.
+    ''' Writes the circuits (name, then netlist lines) as a circuit file and opens it with
+    ''' File > Open. Returns the file's full path.
+    ''' </summary>
+    Public Function Open(ByVal name As String, ParamArray circuits()() As String) As String
+        Dim file As String = Path.GetFullPath(name)
+        IO.File.WriteAllText(file, String.Join("==========" & vbLf, circuits.Select(Function(c) c(0) & vbLf & "+++++" & vbLf & String.Join(vbLf, c.Skip(1)) & vbLf & "+++++" & vbLf)))
+        Answers.Enqueue(file)
+        Window().OpenFileToolStripMenuItem1.PerformClick()
+        Return file
+    End Function
+
+    ''' <summary>
+    ''' Opens the netlist as a one-circuit file, chooses it in the combo box and runs Analysis >
+    ''' Analysis/Simulate. Returns what 9999Result.txt then holds.
     ''' </summary>
     Public Function Simulate(ByVal ParamArray lines() As String) As String
-        Dim w = Window()
-        Dim circuit As String = Path.GetFullPath("circuit.txt")
-        File.WriteAllText(circuit, "circuit" & vbLf & "+++++" & vbLf & String.Join(vbLf, lines) & vbLf & "+++++" & vbLf)
-        Answers.Enqueue(circuit)
-        w.OpenFileToolStripMenuItem1.PerformClick()
-        w.CircuitComboBox.SelectedIndex = 0
+        Open("circuit.txt", {"circuit"}.Concat(lines).ToArray)
+        Window().CircuitComboBox.SelectedIndex = 0
         Messages.Clear()
-        w.AnalyszsSimulateToolStripMenuItem.PerformClick()
+        Window().AnalyszsSimulateToolStripMenuItem.PerformClick()
         Return File.ReadAllText("9999Result.txt")
     End Function
+
+    ''' <summary>
+    ''' Puts the pointer on point (x, y) of the picture box, as the program reads
+    ''' Control.MousePosition, and raises the box's mouse event of that name.
+    ''' </summary>
+    Public Sub Mouse(ByVal name As String, ByVal x As Integer, ByVal y As Integer, Optional ByVal button As MouseButtons = MouseButtons.Left, Optional ByVal delta As Integer = 0)
+        Dim box = Window().SuPicture
+        Cursor.Position = box.PointToScreen(New Point(x, y))
+        WaitFor(Function() box.PointToClient(Control.MousePosition) = New Point(x, y))
+        GetType(Control).GetMethod("On" & name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New MouseEventArgs(button, 1, x, y, delta)})
+    End Sub
 
     Public Sub WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Double = 10)
         Dim until As Date = Now.AddSeconds(seconds)
@@ -62,14 +83,22 @@ Public Module UI
             If boxes.Count = 1 And ok IsNot Nothing Then
                 boxes(0).Text = If(Answers.Count > 0, Answers.Dequeue, "")
                 ok.PerformClick()
-            ElseIf open IsNot Nothing Then
-                All(f).Where(Function(c) c.GetType Is GetType(ComboBox)).Last.Text = If(Answers.Count > 0, Answers.Dequeue, "")
+            ElseIf open IsNot Nothing And Answers.Count > 0 Then
+                All(f).Where(Function(c) c.GetType Is GetType(ComboBox)).Last.Text = Answers.Dequeue
                 open.PerformClick()
+            ElseIf open IsNot Nothing Then
+                All(f).OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
             Else
-                ' A message box: keep its text (Mono keeps it in msgbox_text) and close it.
-                Dim text = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                ' A message box: keep its text (Mono keeps it in msgbox_text), then answer OK when
+                ' the test queued "OK", else close it (Cancel where it offers one).
+                Dim text = f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 Messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
-                f.Close()
+                If Answers.Count > 0 AndAlso Answers.Peek = "OK" Then
+                    Answers.Dequeue()
+                    ok.PerformClick()
+                Else
+                    f.Close()
+                End If
             End If
         Next
     End Sub
@@ -77,5 +106,4 @@ Public Module UI
     Private Function All(ByVal c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(All(x)))
     End Function
-
 End Module
