@@ -65,6 +65,11 @@ Public Module UI
         GetType(Control).GetMethod("On" & name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New MouseEventArgs(button, 1, x, y, delta)})
     End Sub
 
+    ''' <summary>Simulate's result, a line each, with runs of spaces folded to one.</summary>
+    Public Function Table(ByVal ParamArray lines() As String) As String()
+        Return Simulate(lines).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) System.Text.RegularExpressions.Regex.Replace(l.Trim, "\s+", " ")).ToArray
+    End Function
+
     Public Sub WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Double = 10)
         Dim until As Date = Now.AddSeconds(seconds)
         While Not condition() And Now < until
