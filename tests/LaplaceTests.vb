@@ -1,0 +1,86 @@
+Imports MathNetNumeric
+
+''' <summary>Laplace analysis, transfer functions and plots (jobs 15-18).</summary>
+<Collection("window")>
+Public Class LaplaceTests
+    Private Function Trace() As Drawing.PointF()
+        Return SuDeclare.xyT(0).p.Take(SuDeclare.xyT(0).No + 1).ToArray
+    End Function
+
+    Private Function At(ByVal t As Single) As Double
+        Return Trace.First(Function(p) Math.Abs(p.X - t) < 0.0001).Y
+    End Function
+
+    <Fact>
+    Public Sub TimeSeriesOfACapacitorWithAnInitialVoltage()
+        Dim t = UI.Table("sV 1,0 10u(t)", "R 1,2 1k", "C 2,0 1m,4", "PLOT V,2,0 TRACET,0,5,500|X,0,5|Y,0,12")
+        Assert.Contains("2 [-6exp(-1t)+10]u(t)", t)
+        Assert.Equal(502, Trace.Length)
+        Assert.Equal(10 - 6 * Math.Exp(-2.5), At(2.5), 3)
+    End Sub
+
+    <Fact>
+    Public Sub OneNodePlotIsTheVoltageToGround()
+        UI.Simulate("sV 1,0 10u(t)", "R 1,2 1k", "C 2,0 1m,4", "PLOT V,2 TRACET,0,5,100|Y,-12,12")
+        Assert.Equal(4, At(0), 3)
+        Assert.Equal(10 - 6 * Math.Exp(-5), At(5), 3)
+    End Sub
+
+    <Fact>
+    Public Sub SwitchOpensAtTwoSeconds()
+        Dim t = UI.Table("sV 1,0 10u(t)", "R 1,2 1k", "C 2,0 1m", "SOpen 2,3 2", "R 3,0 1k", "PLOT V,2,0 TRACET,0,5,100|Y,0,12")
+        Assert.Contains("2 [-5.092exp(-1(t-2))+10]u(t-2)", t)
+        Assert.Equal(5 * (1 - Math.Exp(-2)), At(1), 3)
+        Assert.Equal(10 - 5.092 * Math.Exp(-3), At(5), 2)
+    End Sub
+
+    <Fact>
+    Public Sub PeriodicSourceChargesAndDischarges()
+        UI.Simulate("sV 1,0 P|5;1|0;1|x3", "R 1,2 1k", "C 2,0 1m", "PLOT V,2,0 TRACET,0,6,120|Y,0,6")
+        Assert.EndsWith("sPeriod", UI.Window.Text)
+        Assert.Equal(5 * (1 - Math.Exp(-1)), At(1), 3)
+        Assert.Equal(5 * (1 - Math.Exp(-1)) * Math.Exp(-0.5), At(1.5), 3)
+    End Sub
+
+    <Fact>
+    Public Sub SelectedSourceAndThevenin()
+        Assert.Contains("2 [5]u(t)", UI.Table("sV 1,0 10u(t) SELECTED", "R 1,2 1", "R 2,0 1", "sI 0,2 2u(t)"))
+        Dim t = UI.Table("sV 1,0 10u(t)", "R 1,2 1k", "R 2,0 1k", "THEVENIN 2,0")
+        Assert.Contains("Thevenin's Voltage = 1*(5)/(1,0)", t)
+        Assert.Contains("Thevenin's Impedance = 500*(1)/(1)", t)
+    End Sub
+
+    <Fact>
+    Public Sub TransferFunctionsOverOneNodeAndOverElementCurrents()
+        Assert.Contains("H= (V,2) / (V,1)=[1exp(-1t)]u(t)", UI.Table("sV 1,0 1u(t)", "R 1,2 1k", "C 2,0 1m", "H V,2/V,1"))
+        Assert.Contains("H= (I,3,0,R,1k) / (I,1,2,R,1k)= 5", UI.Table("dcV 1,0 2", "R 1,2 1k", "R 2,0 1k", "Vcvs 3,0 5,2,0", "R 3,0 1k", "H I,3,0,R,1k/I,1,2,R,1k"))
+        Assert.Contains("H= (I,2,0,C,1m) / (V,1,0)=1md(t) + [-1mexp(-1t)]u(t)", UI.Table("sV 1,0 1u(t)", "R 1,2 1k", "C 2,0 1m", "PRINTH(S) I,2,0,C,1m/V,1,0"))
+    End Sub
+
+    <Fact>
+    Public Sub TimeFunctionAndDifferentialEquationArePlotted()
+        UI.Simulate("H(T) X 2exp(-3t)", "PLOT X TRACET,0,2,100|Y,0,2.2")
+        Assert.Equal(2, At(0), 3)
+        Assert.Equal(2 * Math.Exp(-3), At(1), 3)
+        UI.Simulate("INTIDIFFEQ yy ddf+3df+2f=u(t) f(0)=1,df(0)=0", "PLOT yy TRACET,0,5,100|Y,0,2")
+        Assert.Equal(0.5 + Math.Exp(-2.5) - 0.5 * Math.Exp(-5), At(2.5), 3)
+    End Sub
+
+    <Fact>
+    Public Sub SymbolicFunctionWithBodeAndNyquist()
+        UI.Simulate("H(S) G (1)/(1,1)", "BODE G X,-1,2,1,LOG|SWEEPW,-1,2,30,LOG")
+        Assert.Equal(0.7071, SuDeclare.Bode(0).yHcom(10).Magnitude, 4)
+        Assert.Equal(-45, SuDeclare.Bode(0).yHcomPhase(10), 3)
+        UI.Simulate("H(S) G (1)/(1,1)", "PLOTNYQUIST G SWEEPW|-10|10|200,X|-1|1")
+        Assert.True(SuDeclare.xyT(0).FlagHadData)
+    End Sub
+
+    <Fact>
+    Public Sub PeriodWaveAndPrint()
+        UI.Simulate("PLOTPERIODWAVES TriangularWave AMPLITUDE,2|PERIOD,1|TRACET,0,3,300|NWAVE,20|L,300,100")
+        Assert.Equal(1.2, At(0.3), 2)
+        Assert.Equal(1.99, At(1.5), 2)
+        Dim t = UI.Table("H(S) G (1)/(1,1)", "PRINT G POLES,ZEROS,K|2,C")
+        Assert.Equal({"Poles:", "(-1 , 0)", "Poles of k = 2", "(-3 , 0)"}, t.SkipWhile(Function(l) l <> "Poles:").Take(4))
+    End Sub
+End Class
