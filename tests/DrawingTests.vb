@@ -108,14 +108,32 @@ Public Class DrawingTests
     End Sub
 
     <Fact>
-    Public Sub ResizingTheWindowLaysThePictureOutAgain()
+    Public Sub TheCircuitBoxDragsWithTheRightButtonAndWidensWithTheLeft()
+        Dim box = UI.Window.GBCircuit
+        UI.Mouse("MouseDown", 100, 10, MouseButtons.Right, 0, box)
+        UI.Mouse("MouseMove", 130, 60, MouseButtons.Right, 0, box)
+        Assert.Equal(New Point(30, UI.Window.MenuCircuit.Height + 50), box.Location)
+        UI.Mouse("MouseDown", 100, 10, MouseButtons.Left, 0, box)
+        UI.Mouse("MouseMove", 160, 10, MouseButtons.Left, 0, box)
+        Assert.Equal(360, box.Width)
+        box.Location = New Point(0, UI.Window.MenuCircuit.Height)
+        box.Width = 300
+    End Sub
+
+    <Fact>
+    Public Sub MovingOrResizingTheWindowLaysThePictureOutAgain()
         Dim w = UI.Window()
+        Dim buffer = GetType(Form1).GetField("myBuffer", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim before = buffer.GetValue(w)
+        w.Left += 20
+        Assert.NotSame(before, buffer.GetValue(w))
         w.Width += 40
         Try
             Assert.Equal(w.Width * 2, w.SuPicture.Width)
             Assert.Equal(w.SuPicture.Width, Drawn().Width)
         Finally
             w.Width -= 40
+            w.Left -= 20
         End Try
     End Sub
 End Class

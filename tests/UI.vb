@@ -55,11 +55,11 @@ Public Module UI
     End Function
 
     ''' <summary>
-    ''' Puts the pointer on point (x, y) of the picture box, as the program reads
-    ''' Control.MousePosition, and raises the box's mouse event of that name.
+    ''' Puts the pointer on point (x, y) of the picture box (or of the control given), as the
+    ''' program reads Control.MousePosition, and raises the control's mouse event of that name.
     ''' </summary>
-    Public Sub Mouse(ByVal name As String, ByVal x As Integer, ByVal y As Integer, Optional ByVal button As MouseButtons = MouseButtons.Left, Optional ByVal delta As Integer = 0)
-        Dim box = Window().SuPicture
+    Public Sub Mouse(ByVal name As String, ByVal x As Integer, ByVal y As Integer, Optional ByVal button As MouseButtons = MouseButtons.Left, Optional ByVal delta As Integer = 0, Optional ByVal box As Control = Nothing)
+        If box Is Nothing Then box = Window().SuPicture
         Cursor.Position = box.PointToScreen(New Point(x, y))
         WaitFor(Function() box.PointToClient(Control.MousePosition) = New Point(x, y))
         GetType(Control).GetMethod("On" & name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New MouseEventArgs(button, 1, x, y, delta)})
