@@ -348,8 +348,8 @@ Partial Public Class Form1
     Private Sub PlotCompAc(ByVal s As String)
         suComp(suNo.PlotCompNo).TypeNo = 10
         If s = "I" Then
-            PlotCompCurrent()
-            suComp(suNo.PlotCompNo).TypeNo = 10
+            PlotCompSourceBody(10, 0, -10, 0)
+            PlotArrowName(PP(4, 0), PP(4, 1), PP(5, 0), PP(5, 1), "", suComp(suNo.PlotCompNo).ColorSymbol, 6)
         Else
             PlotCompSourceBody(0, -9, 3, -5, 0, 0, -3, 5, 0, 9)
             PlotLinesSymbol(4, 8)
