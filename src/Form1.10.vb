@@ -18,7 +18,8 @@ Partial Public Class Form1
         nodeL1 = ele(i).L1
         Debug.Print("**** current Label111111= " & ele(i).L1)
         For j = 0 To NoElement
-            If (i <> j) Then
+            ' A blocked source stands aside, so its current is no part of the sum.
+            If (i <> j) And Not ele(j).Block Then
 
                 If nodeL1 = ele(j).L1 Then
                     name = ele(j).Name
@@ -71,7 +72,12 @@ Partial Public Class Form1
             End If
 
         Next
-
+        ' An op-amp's output current comes from ground, so it leaves the ground node.
+        If nodeL1 = 0 Then
+            For j = 0 To NoElement
+                If ele(j).Name = "OpAmp" Then ele(i).Current = ele(i).Current + ele(j).Current
+            Next
+        End If
     End Sub
     ''' <summary>
     ''' Fills voltage-type sources still at 0 from another voltage source on a shared node. An
@@ -181,20 +187,20 @@ Partial Public Class Form1
             If ele(i).Name = "Ccvs" Then
                 If Node(CNo2NoNode(ele(i).CNo1)).UnderNode Then
                     cno = ele(i).CNo1
-                    ' The row is assigned, not added to. It reads V1 = Value * (Vc1 - Vc2) /
+                    ' The row is assigned, not added to. It reads V1 = V2 + Value * (Vc1 - Vc2) /
                     ' dcCcvsR, taking the controlling current as the voltage across dcCcvsR. For
-                    ' example, Value 100, dcCcvsR 1000 and a 2 V difference give 0.2 V.
+                    ' example, Value 100, dcCcvsR 1000, a 2 V difference and V2 = 0 give 0.2 V.
                     A(cno, cno) = 1
                     RealFillAb(cno, ele(i).dcCcvsCNo1, -ele(i).Value / ele(i).dcCcvsR, Node(CNo2NoNode(ele(i).dcCcvsCNo1)).Voltage)
                     RealFillAb(cno, ele(i).dcCcvsCNo2, ele(i).Value / ele(i).dcCcvsR, Node(CNo2NoNode(ele(i).dcCcvsCNo2)).Voltage)
-
+                    b(cno) = b(cno) + Node(CNo2NoNode(ele(i).CNo2)).Voltage
                 End If
                 If Node(CNo2NoNode(ele(i).CNo2)).UnderNode Then
                     cno = ele(i).CNo2
                     A(cno, cno) = -1
                     RealFillAb(cno, ele(i).dcCcvsCNo1, -ele(i).Value / ele(i).dcCcvsR, Node(CNo2NoNode(ele(i).dcCcvsCNo1)).Voltage)
                     RealFillAb(cno, ele(i).dcCcvsCNo2, ele(i).Value / ele(i).dcCcvsR, Node(CNo2NoNode(ele(i).dcCcvsCNo2)).Voltage)
-
+                    b(cno) = b(cno) - Node(CNo2NoNode(ele(i).CNo1)).Voltage
                 End If
             End If
             If ele(i).Name = "Vcvs" Then

@@ -197,8 +197,13 @@ SkipP:
                     If (ele(i).depName.ToUpper = "DCV") Then
 
                         For j = 0 To NoElement
+                            If (j <> i) And (ele(j).L1 = ele(i).dcCccsLabel1) And (ele(j).Name.ToUpper = "R") Then
+                                RealFillAb(row, Label2CNo(ele(j).L1), ele(i).Value / ele(j).Value, Node(Label2NoNode(ele(j).L1)).Voltage)
+                                RealFillAb(row, Label2CNo(ele(j).L2), -ele(i).Value / ele(j).Value, Node(Label2NoNode(ele(j).L2)).Voltage)
+                            End If
                             If (j <> i) And (ele(j).L2 = ele(i).dcCccsLabel1) And (ele(j).Name.ToUpper = "R") Then
-
+                                RealFillAb(row, Label2CNo(ele(j).L1), -ele(i).Value / ele(j).Value, Node(Label2NoNode(ele(j).L1)).Voltage)
+                                RealFillAb(row, Label2CNo(ele(j).L2), ele(i).Value / ele(j).Value, Node(Label2NoNode(ele(j).L2)).Voltage)
                             End If
                         Next j
                     Else

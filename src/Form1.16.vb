@@ -39,10 +39,18 @@ Partial Public Class Form1
                 SuperpositionText = SuperpositionText & FileResultText & vbCrLf & vbCrLf
             End If
         Next
+        ' Each pass is logged to the result text above, so the final redraw logs nothing more.
+        ResultTextFlag = False
     End Sub
     Private Sub comNodeAnalysisSelectedSource()
         Debug.Print(" *******  comNodeAnalysisSelectedSource begin ******************************** ")
         Dim Name As String
+        ' Names and values are saved and put back after the solve, as in the superposition
+        ' routine, since comVIRLC2complex turns the other sources off and a dc pass renames L and C.
+        For i = 0 To NoElement
+            ele(i).NameBack = ele(i).Name
+            ele(i).ValueBack = ele(i).Value
+        Next
         For i = 0 To NoElement
             If ele(i).SelectedSourceMark = True Then
                 Name = ele(i).Name
@@ -58,6 +66,10 @@ Partial Public Class Form1
                 comVIRLC2complex(i, False)
                 comInitialNodeAndElement()
                 comNodeAnalysis()
+                For j = 0 To NoElement
+                    ele(j).Value = ele(j).ValueBack
+                    ele(j).Name = ele(j).NameBack
+                Next
             End If
         Next
     End Sub
@@ -166,6 +178,8 @@ Partial Public Class Form1
         Hs = New NDPolynomial(bode.HsString)
         Dim FreqNo As Integer = bode.yHcom.Length - 1
         Dim gsFreq As Complex32
+        ' xFreq is in Hz for SWEEPF, while H is evaluated in rad/s.
+        Dim f2Omega As Double = If(bode.SweepWorF = "SWEEPF", 2.0 * PI, 1.0)
 
         Dim i, j, k As Integer
         For i = 0 To FreqNo - 1
@@ -197,7 +211,7 @@ Partial Public Class Form1
             ' relative to the low end.
             While k <= 100
                 fTmp = (ftmp_Low + ftmp_High) / 2
-                gsFreq = Hs.s2jOmega(fTmp)
+                gsFreq = Hs.s2jOmega(fTmp * f2Omega)
                 gFreq = gsFreq.Magnitude
                 If Abs(gFreq - 1) < 0.00001 Then
                     bode.Wgc = fTmp
@@ -245,7 +259,7 @@ Partial Public Class Form1
         k = 0
         While k <= 100
             fTmp2 = (ftmp_Low2 + ftmp_High2) / 2
-            gsFreq = Hs.s2jOmega(fTmp2)
+            gsFreq = Hs.s2jOmega(fTmp2 * f2Omega)
             PhsFreq = gsFreq.Phase / deg2pi
             ' A single evaluation returns the principal phase, so positive values are moved down
             ' by 360 to compare with the unwrapped -180 line.
@@ -452,7 +466,21 @@ Partial Public Class Form1
                 If SourceName = "acV" Then
                     ele(SourceNo).Name = "dcV"
                 End If
+                ' For the dc term an L is a 0 V source (short) and a C a 0 A source (open), as in
+                ' comVIRLC2complex. They are put back after the solve, the L's current turned to
+                ' run from its L1 to its L2 as in the ac terms.
+                For k = 0 To NoElement
+                    ele(k).NameBack = ele(k).Name
+                    ele(k).ValueBack = ele(k).Value
+                    If ele(k).Name = "L" Then ele(k).Name = "dcV" : ele(k).Value = 0
+                    If ele(k).Name = "C" Then ele(k).Name = "dcI" : ele(k).Value = 0
+                Next
                 RealNodeAnalysisAllSources()
+                For k = 0 To NoElement
+                    If ele(k).NameBack = "L" Then ele(k).Current = -ele(k).Current
+                    ele(k).Name = ele(k).NameBack
+                    ele(k).Value = ele(k).ValueBack
+                Next
                 FlagResult = FlagResults.Real
             End If
 

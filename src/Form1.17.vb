@@ -253,10 +253,11 @@ Partial Public Class Form1
                 If flag Then
                     i = SuDeclare.ele(j).CNo1
                     ' This row gets V(CNo1) - Value*(V(CcvsCNo1) - V(CcvsCNo2))/depZ on the left
-                    ' side.
+                    ' side, and the other end's known voltage on the right.
                     cA(i, i) = 1
                     comFillAb(i, SuDeclare.ele(j).CcvsCNo1, -SuDeclare.ele(j).ValueComplex32 / SuDeclare.ele(j).depZ, SuDeclare.Node(CNo2NoNode(SuDeclare.ele(j).CcvsCNo1)).VComplex32)
                     comFillAb(i, SuDeclare.ele(j).CcvsCNo2, SuDeclare.ele(j).ValueComplex32 / SuDeclare.ele(j).depZ, SuDeclare.Node(CNo2NoNode(SuDeclare.ele(j).CcvsCNo2)).VComplex32)
+                    cb(i) += SuDeclare.Node(CNo2NoNode(SuDeclare.ele(j).CNo2)).VComplex32
                 End If
                 flag = SuDeclare.Node(CNo2NoNode(SuDeclare.ele(j).CNo2)).UnderNode
                 If flag Then
@@ -266,6 +267,7 @@ Partial Public Class Form1
                     cA(i, i) = -1
                     comFillAb(i, SuDeclare.ele(j).CcvsCNo1, -SuDeclare.ele(j).ValueComplex32 / SuDeclare.ele(j).depZ, SuDeclare.Node(CNo2NoNode(SuDeclare.ele(j).CcvsCNo1)).VComplex32)
                     comFillAb(i, SuDeclare.ele(j).CcvsCNo2, SuDeclare.ele(j).ValueComplex32 / SuDeclare.ele(j).depZ, SuDeclare.Node(CNo2NoNode(SuDeclare.ele(j).CcvsCNo2)).VComplex32)
+                    cb(i) -= SuDeclare.Node(CNo2NoNode(SuDeclare.ele(j).CNo1)).VComplex32
                 End If
             End If
             If SuDeclare.ele(j).Name = "Vcvs" Then

@@ -310,6 +310,9 @@ gotType:
             Dim nDpoly As New NDPolynomial(a.HsString)
             ' A denominator of degree n gives n roots at indices 0 to rBranch.
             rBranch = nDpoly.D.p.Degree - 1
+            ' Room for the first roots and, at each of the kstep + 1 gains, a break-point set and
+            ' the step's own set.
+            ReDim Rdata((2 * a.kstep + 3) * (rBranch + 1), 1)
             ReDim oldList(rBranch, 1) : ReDim newList(rBranch, 1)
             Dim pDD As Polynomial
             pDD = nDpoly.D : pDD.roots(oldList)

@@ -87,7 +87,8 @@ Partial Public Class Form1
         Debug.Print(RecAndPolar("Thevenin's Resistor : ", ele(iVS).ZthComplex32))
         Debug.Print(RecAndPolar("Norton's Current : ", ele(iVS).CnComplex32))
 
-        ' Treats Vth as a peak amplitude, so the conjugate-match power is |Vth|^2 / (8 Re Zth).
+        ' Treats Vth as a peak amplitude (RMS undoes this below), so the conjugate-match power is
+        ' |Vth|^2 / (8 Re Zth).
         ' Example: Vth = 10, Zth = 5 gives 100 / 40 = 2.5. A zero real part divides by zero.
         ele(iVS).MaxPower = (ele(iVS).VthComplex32.Magnitude ^ 2) / 8.0# / ele(iVS).ZthComplex32.Real
         Debug.Print("MaxPower= " & NModify(ele(iVS).MaxPower))
@@ -97,6 +98,8 @@ Partial Public Class Form1
         ele(iVS).MaxPowerRL = RLComplex32.Real
         ComplexLoadM = ele(iVS).VthComplex32 / (ele(iVS).ZthComplex32 + RLComplex32)
         ele(iVS).MaxPowerR = ComplexLoadM.MagnitudeSquared * RLComplex32.Real / 2
+        ' RMS values need no halving, so it is undone as comCalculateElementVoltageDrop does.
+        If simulate.RMS Then ele(iVS).MaxPower *= 2 : ele(iVS).MaxPowerR *= 2
         ' Names and values return to the backups taken at entry; ValueComplex32 is rebuilt only
         ' for pV and pI.
         For j = 0 To NoElement
@@ -116,6 +119,7 @@ Partial Public Class Form1
         '*********************************************
         ele(iVS).PCComplex32 = ele(iVS).VthComplex32 / (ele(iVS).ZthComplex32 + ele(iVS).TheveninZ)
         ele(iVS).PowerComplex32 = ele(iVS).PCComplex32 * ele(iVS).PCComplex32.Conjugate * ele(iVS).TheveninZ / 2
+        If simulate.RMS Then ele(iVS).PowerComplex32 *= 2
         Debug.Print("Resistor - Current - Power )")
         Debug.Print(ele(iVS).TheveninZ.ToString & "    " & ele(iVS).PCComplex32.ToString & "    " & ele(iVS).PowerComplex32.ToString)
     End Sub
@@ -220,6 +224,9 @@ Partial Public Class Form1
         ele(iVS).MaxPowerRL = RLComplex32.Real
         ComplexLoadM = ele(iVS).VthComplex32 / (ele(iVS).ZthComplex32 + RLComplex32)
         ele(iVS).MaxPowerR = ComplexLoadM.MagnitudeSquared * RLComplex32.Real / 2
+        ' A dc source's value is no peak amplitude, so the halving is undone for it.
+        Dim dcSource As Boolean = VinNo > -1 AndAlso (ele(VinNo).Name = "dcV" Or ele(VinNo).Name = "dcI")
+        If dcSource Then ele(iVS).MaxPower *= 2 : ele(iVS).MaxPowerR *= 2
 
         For j = 0 To NoElement
             ele(j).Name = ele(j).NameBack
@@ -232,6 +239,7 @@ Partial Public Class Form1
         '*********************************************
         ele(iVS).PCComplex32 = ele(iVS).VthComplex32 / (ele(iVS).ZthComplex32 + ele(iVS).TheveninZ)
         ele(iVS).PowerComplex32 = ele(iVS).PCComplex32 * ele(iVS).PCComplex32.Conjugate * ele(iVS).TheveninZ / 2
+        If dcSource Then ele(iVS).PowerComplex32 *= 2
         Debug.Print("Resistor - Current - Power )")
         Debug.Print(ele(iVS).TheveninZ.ToString & "    " & ele(iVS).PCComplex32.ToString & "    " & ele(iVS).PowerComplex32.ToString)
     End Sub

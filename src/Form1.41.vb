@@ -298,6 +298,8 @@ Partial Public Class Form1
                 simulate.CL = False
                 simulate.Hs = False
                 simulate.Block = False
+                ' The source a pass ran on is no part of the next run's state.
+                SourceName = ""
                 simulate.PeriodWave = False
                 ' The fixed bounds require TransF to hold at least 11 entries, and xyT and Bode at
                 ' least 6.

@@ -49,7 +49,8 @@ Partial Public Class Form1
         Dim temp As Double
         Dim i As Integer, j As Integer, u As Double, X0 As Double
         a.Omega0 = 2 * PI / a.Period
-        temp = 2 * a.A / a.Period
+        ' The n-th coefficient is 2*A/(n*PI)*Sin(n*PI*Tau/Period); the 1/n is in the sum below.
+        temp = 2 * a.A / PI
         ' X0 is the DC level A*Tau/Period, so a duty of Tau/Period=0.25 gives X0=A/4.
         X0 = a.A * a.Tau / a.Period
         ReDim a.x(a.tpoints)
@@ -221,7 +222,7 @@ Partial Public Class Form1
         snWave = Split(MultiWave, ",")
         Dim val(0 To snWave.Length - 1) As Double, omega(0 To snWave.Length - 1) As Double, phases(0 To snWave.Length - 1) As Double, wave(0 To snWave.Length - 1) As String
         For i = 0 To snWave.Length - 1
-            ' A term is either a bare constant "amp" or "amp|C|omega|phase" with C or S. When a
+            ' A term is either a bare constant "amp" or "amp|cos|omega|phase" with cos or sin. When a
             ' bar is present, four fields are required, and fewer raise an index exception at
             ' ts(2) or ts(3).
             ts = Split(snWave(i), "|")
@@ -229,14 +230,14 @@ Partial Public Class Form1
                 wave(i) = ""
                 val(i) = String2ValueMD(ts(0))
             Else
-                ' A letter other than C or S leaves wave(i) unset, so the term falls to Case Else
+                ' A wave other than cos or sin leaves wave(i) unset, so the term falls to Case Else
                 ' and adds val as a constant.
-                If ts(1).Trim.ToUpper = "C" Then wave(i) = "cos"
-                If ts(1).Trim.ToUpper = "S" Then wave(i) = "sin"
+                If ts(1).Trim.ToUpper = "COS" Then wave(i) = "cos"
+                If ts(1).Trim.ToUpper = "SIN" Then wave(i) = "sin"
                 val(i) = String2ValueMD(ts(0))
                 omega(i) = String2ValueMD(ts(2))
-                ' Phase is entered in degrees and converted here. Below it is subtracted, giving
-                ' val*sin(omega*t - phase).
+                ' Phase is entered in degrees and converted here. Below it is added, giving
+                ' val*sin(omega*t + phase).
                 phases(i) = String2ValueMD(ts(3)) * deg2pi
             End If
         Next
@@ -249,9 +250,9 @@ Partial Public Class Form1
             For j = 0 To snWave.Length - 1
                 Select Case wave(j)
                     Case "sin"
-                        value1 += val(j) * Sin(omega(j) * value - phases(j))
+                        value1 += val(j) * Sin(omega(j) * value + phases(j))
                     Case "cos"
-                        value1 += val(j) * Cos(omega(j) * value - phases(j))
+                        value1 += val(j) * Cos(omega(j) * value + phases(j))
                     Case Else
                         value1 += val(j)
                 End Select

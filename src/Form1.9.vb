@@ -290,6 +290,15 @@ Partial Public Class Form1
         ' This runs before the clean-up loop below, so the zeroing there overrides anything set
         ' here.
         RealCalculateElementCurrentModifyForVSource()
+        ' A Cccs controlled by a dcV carries the gain times that source's current from L1 to L2,
+        ' the opposite of the dcV's own sign.
+        For i = 0 To NoElement
+            If ele(i).Name = "Cccs" AndAlso ele(i).depName.ToUpper = "DCV" Then
+                For j = 0 To NoElement
+                    If ele(j).Name = "dcV" And ele(j).L1 = ele(i).dcCccsLabel1 And ele(j).L2 = ele(i).dcCccsLabel2 Then ele(i).Current = -ele(i).Value * ele(j).Current
+                Next
+            End If
+        Next
         ' Clean-up after all currents are known. A source terminal on a node with only one
         ' connection is dangling, so its current is cleared. On a node with two connections the
         ' source is in series with the other element there; if that element is a resistor carrying
@@ -333,7 +342,7 @@ Partial Public Class Form1
         Debug.Print("**** current Label22222= " + CStr(ele(i).L2))
         LabelV = ele(i).L2
         For loop2 = 0 To NoElement
-            If i <> loop2 Then
+            If i <> loop2 And Not ele(loop2).Block Then
                 If LabelV = ele(loop2).L1 Then
                     Select Case ele(loop2).Name
                         Case = "R"
@@ -381,5 +390,11 @@ Partial Public Class Form1
                 End If
             End If
         Next
+        ' An op-amp's output current comes from ground, so it leaves the ground node.
+        If LabelV = 0 Then
+            For loop2 = 0 To NoElement
+                If ele(loop2).Name = "OpAmp" Then ele(i).Current = ele(i).Current - ele(loop2).Current
+            Next
+        End If
     End Sub
 End Class

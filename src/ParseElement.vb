@@ -560,8 +560,9 @@ Module ParseElement
                     If tempS.Length = 2 Then Td = "(" & Td.Trim & ")*" & tempS(1)
                     HsVariable(HsNo, 2) = Td
                 End If
-                ' q(2) always sets columns 1 and 2, replacing any values set from the "=" form
-                ' above.
+                ' A third group q(2) sets columns 1 and 2, replacing any values set from the "="
+                ' form above.
+                If eleNum < 2 Then Exit Sub
                 HsVariable(HsNo, 1) = q(2)
                 Hd = LaplaceSourceM(q(2)).Coeffieients2String
                 tempS = Split(Hd, "*")
@@ -589,10 +590,6 @@ Module ParseElement
                 If tempPR.Length = 2 Then Bode(BodeNo).DownString = tempPR(1).ToUpper
                 Bode(BodeNo).Parameter = changePlotS(q(2))
 
-            ' These keywords return with CheckOk still True and nothing stored.
-            Case "PLOTRLOCUS"
-                Exit Sub
-
             Case "PLOTPERIODWAVES"
                 ele.Name = "PLOTPERIODWAVE"
                 xyTNo = xyTNo + 1
@@ -605,12 +602,12 @@ Module ParseElement
                 xyT(xyTNo).Parameter = changePlotS(q(2))
                 Debug.Print("-asd -- " & xyT(xyTNo).Parameter)
 
-            Case "PLOTNYQUIST"
+            Case "PLOTNYQUIST", "PLOTRLOCUS"
                 ele.Name = "PLOT"
                 xyTNo = xyTNo + 1
-                xyT(xyTNo).Type = "PLOTNYQUIST"
+                xyT(xyTNo).Type = q(0).ToUpper
                 ele.CheckOk = False
-                ' Nyquist text is kept as written, unlike PLOT, which swaps separators.
+                ' Nyquist and root-locus text is kept as written, unlike PLOT, which swaps separators.
                 xyT(xyTNo).VIString = q(1)
                 xyT(xyTNo).LabelCaption = q(1)
                 xyT(xyTNo).VariableName = q(1)

@@ -193,7 +193,8 @@ Public Class Polynomial
         End If
     End Sub
     ''' <summary>
-    ''' Real roots (|imaginary| &lt; 1e-6) become s - root. Complex roots are assumed to arrive as
+    ''' Real roots (|imaginary| &lt; 1e-3, as the numeric roots of a repeated root spread up to
+    ''' some 1e-4 apart) become s - root. Complex roots are assumed to arrive as
     ''' adjacent conjugates: the first of a pair becomes s^2 - 2Re s + |r|^2 and the second is
     ''' skipped. For example, -1±2i gives s^2 + 2s + 5.
     ''' </summary>
@@ -206,7 +207,7 @@ Public Class Polynomial
         ' pD holds at most 101 factors, indices 0 to 100.
         For i = 0 To r.Length - 1
             b1 = r(i).Real
-            If Math.Abs(r(i).Imaginary) < 0.000001 Then
+            If Math.Abs(r(i).Imaginary) < 0.001 Then
                 j = j + 1
                 b1 = -r(i).Real
                 AdjustForRoot(b1)
@@ -276,7 +277,7 @@ er:
         r = p.Roots
         Dim phi As New Polynomial(1)
         For i = 0 To r.Length - 1
-            ' Only roots whose imaginary part is exactly 0 are used here, unlike the 1e-6
+            ' Only roots whose imaginary part is exactly 0 are used here, unlike the 1e-3
             ' tolerance in PowerSeperate.
             If r(i).Imaginary = 0 Then
                 a = -r(i).Real

@@ -74,6 +74,51 @@ Public Class AcTests
     End Sub
 
     <Fact>
+    Public Sub MultiWavesTraceFollowsTheWaveAndItsPhase()
+        UI.Simulate("acVm 1,0 3cos(5t+90)", "R 1,0 1", "MULTIWAVES V,1", "PLOT V,1 TRACET,0,1.2,100|X,0,1.2|Y,-4,4")
+        For Each point In SuDeclare.xyT(0).p
+            Assert.Equal(-3 * Math.Sin(5 * point.X), point.Y, 3)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub MultiFrequencyDcTermShortsTheLAndOpensTheC()
+        Dim t = UI.Table("acVm 1,0 2|3cos(5t+10)|1sin(10t)", "R 1,2 1", "C 2,0 0.1", "L 2,3 0.2", "R 3,0 2", "MULTIWAVES V,2", "MULTIWAVES I,2,3,L,0.2")
+        Assert.Contains(t, Function(l) l.StartsWith("V|2 = 1.33333333333333,2.095|cos|5|"))
+        Assert.Contains(t, Function(l) l.StartsWith("I|2|3|L|0.2 = .666666666666667,"))
+        t = UI.Table("acIm 0,1 1|2cos(10t+30)|0.5sin(20t)", "R 1,0 2", "C 1,0 0.05", "L 1,2 0.1", "R 2,0 1", "MULTIWAVES V,1", "MULTIWAVES V,1,2")
+        Assert.Contains(t, Function(l) l.StartsWith("V|1 = .666666666666667,"))
+        Assert.Contains(t, Function(l) l.StartsWith("V|1|2 = 0,"))
+    End Sub
+
+    <Fact>
+    Public Sub TheveninPowerIsNotHalvedForRmsOrDcSources()
+        Dim t = UI.Table("pV 1,0 10,30 RMS", "Z 1,2 3+j4", "Z 2,0 -j4", "pI 0,2 1,0", "Z 2,3 2", "Z 3,0 6,60", "THEVENIN 3,0 4+j2")
+        Assert.Contains("Max Power= 7.334", t)
+        Assert.Contains("Complex power = ( 5.949, 2.974) = 6.651∠26.57∘", t)
+        t = UI.Table("dcV 1,0 10", "R 1,2 1k", "C 2,0 1u", "R 2,0 1k", "THEVENIN 2,0")
+        Assert.Contains("Max Power = 12.5m", t)
+        Assert.Contains("Max Power(R = 500)= 12.5m", t)
+    End Sub
+
+    <Fact>
+    Public Sub SelectedDcSourceInAnAcCircuitPutsTheElementsBack()
+        Dim t = UI.Table("acV 1,0 10cos(1000t)", "dcV 3,0 6 SELECTED", "R 1,2 1k", "C 2,0 1u", "R 2,3 1k", "L 3,4 1", "R 4,0 2k")
+        Assert.Equal({"2 3", "4 6"}, t.Where(Function(l) l.StartsWith("2 ") Or l.StartsWith("4 ")))
+        Assert.Contains("C 2 0 1u 0∠0∘ 0 0∠0∘", t)
+        Assert.Contains(t, Function(l) l.StartsWith("L 3 4 1 3m"))
+        Assert.Equal(10.0, SuDeclare.ele(0).Value)
+        ' The next run's powers are not doubled as a dc pass's are.
+        Assert.Contains("pV 1 0 1∠-30∘ -4.33 5∠-150∘", UI.Table("pV 1,0 10,0", "Z 1,0 10,30"))
+    End Sub
+
+    <Fact>
+    Public Sub SuperpositionLogsEachPassOnce()
+        Dim t = UI.Table("acV 1,0 10cos(1000t)", "acV 3,0 5cos(500t+20)", "R 1,2 1k", "C 2,0 1u", "L 2,3 2")
+        Assert.Equal({"Name= acV Omega= 1K", "Name= acV Omega= 500"}, t.Where(Function(l) l.StartsWith("Name=")))
+    End Sub
+
+    <Fact>
     Public Sub SweepStoresTheBodeSamples()
         UI.Simulate("acV 1,0 1cos(2pi*ft) SweepF,1,4,6,LOG", "R 1,2 1k", "C 2,0 1u", "BODE V,2/V,1 X,1,4,1,LOG|L,300,100,100")
         Dim b = SuDeclare.Bode(0)

@@ -32,6 +32,23 @@ Public Class DcTests
     End Sub
 
     <Fact>
+    Public Sub CurrentControlledSourcesReadADcVAndAKnownNode()
+        Dim t = UI.Table("dcV 1,0 10", "R 1,2 1k", "R 2,0 1k", "Cccs 0,3 2,dcV,1,0,10", "R 3,0 500")
+        Assert.Contains("3 -5", t)
+        Assert.Contains("Cccs 0 3 ---- -10m -50m", t)
+        Assert.Contains("3 21/2", UI.Table("dcV 1,0 10", "R 1,2 1k", "R 2,0 1k", "Ccvs 3,1 100,R,1,2,1k", "R 3,0 1k"))
+        Assert.Contains("3 21/2∠0∘", UI.Table("acV 1,0 10cos(100t)", "R 1,2 1k", "R 2,0 1k", "Ccvs 3,1 100,R,1,2,1k", "R 3,0 1k"))
+    End Sub
+
+    <Fact>
+    Public Sub SourceCurrentBesideAnOpAmpInputOrABlockedSource()
+        Dim t = UI.Table("dcV 1,0 1", "OpAmp 1,2,3 741", "R 3,2 9k", "R 2,0 1k", "R 3,0 2k")
+        Assert.Contains("3 10", t)
+        Assert.Contains("dcV 1 0 1 0 0", t)
+        Assert.Contains("dcV 1 0 10 5m -50m", UI.Table("dcV 1,0 10", "dcV 1,0 5", "R 1,0 2k"))
+    End Sub
+
+    <Fact>
     Public Sub TransistorsAndOpAmpGiveTheirHandValues()
         Dim t = UI.Table("dcV 1,0 12", "R 1,2 2k", "dcV 3,0 2", "R 3,4 10k", "npn 2,4,5 0.7,100", "R 5,0 1k")
         Assert.Equal({"2 9.658", "4 1.883", "5 1.183"}, t.Where(Function(l) {"2 ", "4 ", "5 "}.Any(Function(p) l.StartsWith(p))))

@@ -59,9 +59,11 @@ Public Class LaplaceTests
 
     <Fact>
     Public Sub TimeFunctionAndDifferentialEquationArePlotted()
-        UI.Simulate("H(T) X 2exp(-3t)", "PLOT X TRACET,0,2,100|Y,0,2.2")
-        Assert.Equal(2, At(0), 3)
-        Assert.Equal(2 * Math.Exp(-3), At(1), 3)
+        For Each line In {"H(T) X 2exp(-3t)", "H(T) X=2exp(-3t)"}
+            UI.Simulate(line, "PLOT X TRACET,0,2,100|Y,0,2.2")
+            Assert.Equal(2, At(0), 3)
+            Assert.Equal(2 * Math.Exp(-3), At(1), 3)
+        Next
         UI.Simulate("INTIDIFFEQ yy ddf+3df+2f=u(t) f(0)=1,df(0)=0", "PLOT yy TRACET,0,5,100|Y,0,2")
         Assert.Equal(0.5 + Math.Exp(-2.5) - 0.5 * Math.Exp(-5), At(2.5), 3)
     End Sub
@@ -76,10 +78,44 @@ Public Class LaplaceTests
     End Sub
 
     <Fact>
+    Public Sub SymbolicFunctionMarginsWithASweepInHertz()
+        UI.Simulate("H(S) G (10)/(1,3,3,1)", "BODE G X,-2,1,1,LOG|SWEEPF,-2,1,300,LOG|MARGIN")
+        Dim b = SuDeclare.Bode(0)
+        Assert.Equal(0.2757, b.Wpc, 4)
+        Assert.Equal(-1.94, b.GM, 2)
+        Assert.Equal(0.3037, b.Wgc, 4)
+        Assert.Equal(-7.03, b.PM, 2)
+    End Sub
+
+    <Fact>
+    Public Sub RepeatedPolesAreFoundAsOneAndCloseOnesStayApart()
+        UI.Simulate("H(S) G (10)/(1,3,3,1)", "PLOT G TRACET,0,4,8")
+        Assert.Equal(5 * Math.Exp(-1), At(1), 3)
+        Assert.Equal(20 * Math.Exp(-2), At(2), 3)
+        UI.Simulate("H(S) G (1)/(1,2,1.0001)", "PLOT G TRACET,0,4,8")
+        Assert.Equal(100 * Math.Exp(-2) * Math.Sin(0.02), At(2), 4)
+        Dim t = UI.Table("sV 1,0 1u(t)", "R 1,2 1", "C 2,0 1", "Vcvs 3,0 1,2,0", "R 3,4 1", "C 4,0 1", "Vcvs 5,0 1,4,0", "R 5,6 1", "C 6,0 1")
+        Assert.Contains("6 [-1/2t^2exp(-1t)-1t^1exp(-1t)-1exp(-1t)+1]u(t)", t)
+        Assert.Contains("R 5 6 1 [1/2t^2exp(-1t)]u(t)", t)
+    End Sub
+
+    <Fact>
+    Public Sub RootLocusRunsFromThePoles()
+        UI.Simulate("H(S) G (1)/(1,3,2,0)", "PLOTRLOCUS G TRACEK|0.1|100,X|-4|1,Y|-3|3")
+        Dim r = CType(GetType(Form1).GetField("Rdata", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(UI.Window), Double(,))
+        Assert.Equal({-2.0, -1.0, 0.0}, {r(0, 0), r(1, 0), r(2, 0)}.Select(Function(x) Math.Round(x, 6)).OrderBy(Function(x) x))
+        ' At k = 6 two branches cross the imaginary axis at ±j√2.
+        Assert.Contains(Enumerable.Range(0, r.GetLength(0)), Function(i) Math.Abs(r(i, 0)) < 0.05 And Math.Abs(r(i, 1) - Math.Sqrt(2)) < 0.05)
+    End Sub
+
+    <Fact>
     Public Sub PeriodWaveAndPrint()
         UI.Simulate("PLOTPERIODWAVES TriangularWave AMPLITUDE,2|PERIOD,1|TRACET,0,3,300|NWAVE,20|L,300,100")
         Assert.Equal(1.2, At(0.3), 2)
         Assert.Equal(1.99, At(1.5), 2)
+        UI.Simulate("PLOTPERIODWAVES RectangularPulseTrain TAU,0.5|AMPLITUDE,2|PERIOD,1|TRACET,0,3,300|NWAVE,400|L,300,100")
+        Assert.Equal(2, At(0.1), 2)
+        Assert.Equal(0, At(0.5), 2)
         Dim t = UI.Table("H(S) G (1)/(1,1)", "PRINT G POLES,ZEROS,K|2,C")
         Assert.Equal({"Poles:", "(-1 , 0)", "Poles of k = 2", "(-3 , 0)"}, t.SkipWhile(Function(l) l <> "Poles:").Take(4))
     End Sub
