@@ -104,8 +104,6 @@ Partial Public Class Form1
 
         SuDeclare.NoElement = SuDeclare.NoElement - SuDeclare.NoCLic
 
-        ' Only the per-source analysis prepares plot data. The all-sources and selected-source
-        ' analyses do not call this routine.
         Call LaplacePlotdata()
 
     End Sub
@@ -193,7 +191,7 @@ Partial Public Class Form1
         Next j
 
         SuDeclare.NoElement = SuDeclare.NoElement - SuDeclare.NoCLic
-
+        Call LaplacePlotdata()
 
     End Sub
 

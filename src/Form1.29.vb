@@ -44,10 +44,15 @@ largestep_1000:
         ele(ElementNo).Name = "sI"
         ele(ElementNo).ValueS = "0"
         LaplaceNodeAnalysisAllSources()
+        ' The traces and Bode plots are of the circuit with its terminals open.
+        LaplacePlotdata()
         ele(ElementNo).VthLs = Node(Label2NoNode(ele(ElementNo).L1)).VLs - Node(Label2NoNode(ele(ElementNo).L2)).VLs
         ele(ElementNo).VthLs.Print(" Thevenin's Voltage ")
         '  do  nodeanalysis for Zth 
         Debug.Print("==========  Call Laplace NodeAnalysis for Thevenin Zth ")
+        ' The initial values of C and L are sources too, so they are zeroed for this run and put
+        ' back with the other records below.
+        Dim InitialValues(NoElement) As Double
         For i = 0 To NoElement
             If (ele(i).Name = "sI") Then
                 ele(i).ValueS = "0"
@@ -55,6 +60,8 @@ largestep_1000:
             If (ele(i).Name = "sV") Then
                 ele(i).ValueS = "0"
             End If
+            InitialValues(i) = ele(i).ValueInIpreset
+            ele(i).ValueInIpreset = 0
         Next i
 
         ele(ElementNo).Name = "sV"
@@ -88,6 +95,7 @@ largestep_1000:
             ele(i).Value = ele(i).ValueBack
 
             ele(i).ValueS = ele(i).ValueSBack
+            ele(i).ValueInIpreset = InitialValues(i)
 
         Next i
         '
@@ -107,6 +115,8 @@ largestep_1000:
                 Case "C", "CI"
                     ele(ElementNo).ZconnectedLs = LaplaceC2Ls(ele(ElementNo).Value)
                 Case Else
+                    ' A plain number is a resistance, already read into Value by the parser.
+                    ele(ElementNo).ZconnectedLs = LaplaceR2Ls(ele(ElementNo).Value)
             End Select
             Debug.Print(" asdf " & ele(ElementNo).TheveninZtype & "   value= " & ele(ElementNo).Value)
             ele(ElementNo).ZconnectedLs.Print(".ZconnectedLs= ")

@@ -361,10 +361,14 @@ Partial Public Class Form1
             Psource.pCount += 1
             LaplaceElementModify(TimeMark(k))
             LaplaceNodeAnalysisAllSourcesTimeSerial(TimeMark(k))
+            ' The Bode plots are swept from the first interval, which starts from rest with the
+            ' source on; the traces are stored interval by interval below.
+            If k = TimeStart Then Call LaplacePlotdata(False)
             If xyTNo > -1 Then
                 For i = 0 To xyTNo
-                    If xyT(i).Type = "PLOTXY" Then
-                        PlotXYTraceStoreData(xyT(i), TimeMark(k), TimeMark(k + 1))
+                    ' Only the part of the interval inside the trace's window is stored.
+                    If xyT(i).Type = "PLOTXY" And TimeMark(k) < xyT(i).tE Then
+                        PlotXYTraceStoreData(xyT(i), TimeMark(k), Math.Min(TimeMark(k + 1), xyT(i).tE))
                     End If
                 Next
             End If
@@ -413,10 +417,10 @@ Partial Public Class Form1
             Call LaplaceElementModify(TimeMark(k))
             Call LaplaceNodeAnalysisAllSourcesTimeSerial(TimeMark(k))
             Debug.Print("******* k= " & k & "   TimeMark= " & TimeMark(k) & " ---  " & TimeMark(k + 1))
-            ' No trace data is stored for mark 0.
+            ' No trace data is stored for mark 0, nor past the trace's window.
             If xyTNo > -1 And k > 0 Then
                 For i = 0 To xyTNo
-                    If xyT(i).Type = "PLOTXY" Then PlotXYTraceStoreData(xyT(i), TimeMark(k), TimeMark(k + 1))
+                    If xyT(i).Type = "PLOTXY" And TimeMark(k) < xyT(i).tE Then PlotXYTraceStoreData(xyT(i), TimeMark(k), Math.Min(TimeMark(k + 1), xyT(i).tE))
                 Next
             End If
             Call LaplaceGetCLInitial(k, TimeNo, TimeMark)

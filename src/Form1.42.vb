@@ -164,10 +164,12 @@ Partial Public Class Form1
                             Call comNodeAnalysisSuperpositionSource()
                             FormText = FormText & " == Superposition method : refer to file 9999Result.text"
                         Else
-                            ' With CL but neither s nor ac, the Laplace individual-source routine
-                            ' runs inside the complex path. FormText gets no suffix for this case.
+                            ' With CL but neither s nor ac, the initial values are the only sources:
+                            ' the Laplace all-sources routine solves them together inside the
+                            ' complex path. FormText gets no suffix for this case.
                             If (simulate.s = False And simulate.CL = True And simulate.ac = False) Then
-                                LaplaceNodeAnalysisIndividualSource()
+                                LaplaceNodeAnalysisAllSources()
+                                LaplacePlotdata()
                             Else
                                 Call comNodeAnalysisAllSources()
                                 FormText = FormText & " == AllSources"

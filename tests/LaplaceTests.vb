@@ -51,6 +51,44 @@ Public Class LaplaceTests
     End Sub
 
     <Fact>
+    Public Sub InitialValuesWithoutASourceAddUp()
+        Assert.Contains("2 [5exp(-1t)cos(2t)+5exp(-1t)sin(2t)]u(t)", UI.Table("R 0,1 2", "L 1,2 1,1", "C 2,0 0.2,5"))
+        Assert.Contains("1 [1exp(-2t)+4]u(t)", UI.Table("C 1,0 1,5", "R 1,2 1", "C 2,0 1,3"))
+    End Sub
+
+    <Fact>
+    Public Sub TheveninWithAnInitialValueOrANumericLoad()
+        Dim t = UI.Table("sV 1,0 10u(t)", "R 1,2 2", "C 2,0 0.5,4", "THEVENIN 2,0 R,2")
+        Assert.Contains("Thevenin's Impedance = 2*(1)/(1,1)", t)
+        Assert.Contains("VconnectedT = [-1exp(-2t)+5]u(t)", t)
+        Assert.Contains("VconnectedT = [-5exp(-2t)+5]u(t)", UI.Table("sV 1,0 10u(t)", "R 1,2 2", "C 2,0 0.5", "THEVENIN 2,0 2"))
+    End Sub
+
+    <Fact>
+    Public Sub SelectedPeriodicAndTheveninRunsStoreTheirPlots()
+        UI.Simulate("sV 1,0 10u(t) SELECTED", "R 1,2 1", "C 2,0 1", "PLOT V,2,0 TRACET,0,5,50|X,0,5|Y,0,12")
+        Assert.Equal(10 * (1 - Math.Exp(-1)), At(1), 3)
+        Const bode = "BODE V,2/V,1 SWEEPW,-1,1,20,LOG|X,-1,1,1,LOG|L,300,100,100"
+        For Each circuit In {({"sV 1,0 10u(t) SELECTED", "R 1,2 1", "C 2,0 1", bode}),
+                             ({"sV 1,0 P|5;1|0;1|x3", "R 1,2 1", "C 2,0 1", bode}),
+                             ({"sV 1,0 10u(t)", "R 1,2 2", "C 2,0 0.5", "THEVENIN 2,0 R,2", bode})}
+            UI.Simulate(circuit)
+            Assert.Equal(0.7071, SuDeclare.Bode(0).yHcom(10).Magnitude, 4)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TracesEndAtTheirWindowBeforeTheLastMark()
+        UI.Simulate("sV 1,0 10u(t)", "R 1,2 1k", "C 2,0 1m", "SClose 2,3 5", "R 3,0 1k", "PLOT V,2,0 TRACET,0,1,1000|X,0,1|Y,0,12")
+        Assert.Equal(10 * (1 - Math.Exp(-1)), Trace.Last.Y, 3)
+        UI.Simulate("sV 1,0 P|5;1|0;1|x3", "R 1,2 1", "C 2,0 1", "PLOT V,2,0 TRACET,0,1.5,1000|X,0,1.5|Y,0,6")
+        Assert.Equal(5 * (1 - Math.Exp(-1)) * Math.Exp(-0.5), Trace.Last.Y, 3)
+        UI.Simulate("sV 1,0 10u(t)", "R 1,2 1k", "C 2,0 1m", "SClose 2,3 2", "R 3,0 1k", "PLOT V,2,0 TRACET,0,1,100|X,0,1|Y,0,12")
+        Assert.Equal(1.0F, Trace.Last.X)
+        Assert.Equal(10 * (1 - Math.Exp(-1)), Trace.Last.Y, 3)
+    End Sub
+
+    <Fact>
     Public Sub TransferFunctionsOverOneNodeAndOverElementCurrents()
         Assert.Contains("H= (V,2) / (V,1)=[1exp(-1t)]u(t)", UI.Table("sV 1,0 1u(t)", "R 1,2 1k", "C 2,0 1m", "H V,2/V,1"))
         Assert.Contains("H= (I,3,0,R,1k) / (I,1,2,R,1k)= 5", UI.Table("dcV 1,0 2", "R 1,2 1k", "R 2,0 1k", "Vcvs 3,0 5,2,0", "R 3,0 1k", "H I,3,0,R,1k/I,1,2,R,1k"))
