@@ -86,6 +86,8 @@ Partial Public Class Form1
     End Sub
     Private Sub Form1_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         Dim SuColor As System.Drawing.Color
+        ' The setup is done once; a later activation keeps the box, the picture and the title.
+        If PlotInf.AfterActivated Then Exit Sub
         Me.Text = "CYVOLIO - Circuit Analysis"
 
         GBCircuit.Left = 0

@@ -247,6 +247,11 @@ Partial Public Class Form1
 
     End Sub
 
+    Private Sub SuPicture_Paint(sender As Object, e As PaintEventArgs) Handles SuPicture.Paint
+        ' A repaint of the picture box wipes it, so the buffer is drawn on it again.
+        If myBuffer IsNot Nothing Then myBuffer.Render(e.Graphics)
+    End Sub
+
     Private Sub AllPlotSetUp()
         SuPicture.Left = 0
         ' Placed below the menu strip.

@@ -139,6 +139,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub SuPicture_MouseDown(sender As Object, e As MouseEventArgs) Handles SuPicture.MouseDown
+        ' The wheel goes to the focused control, so the picture takes the focus to zoom.
+        SuPicture.Focus()
         PlotInf.FocusBode = False
         PlotInf.FocusBodeNo = -1
         PlotInf.xyTFocus = False

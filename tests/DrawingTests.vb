@@ -24,6 +24,18 @@ Public Class DrawingTests
         Return count
     End Function
 
+    ''' <summary>Red pixels of the picture as the screen shows it, once pending repaints are done.</summary>
+    Private Function RedOnScreen() As Integer
+        Dim until = Now.AddMilliseconds(500)
+        While Now < until
+            Application.DoEvents()
+        End While
+        Dim w = UI.Window()
+        Dim shot As New Bitmap(w.ClientSize.Width, w.ClientSize.Height - w.SuPicture.Top)
+        Graphics.FromImage(shot).CopyFromScreen(w.SuPicture.PointToScreen(Point.Empty), Point.Empty, shot.Size)
+        Return Red(shot, shot.Width \ 2, shot.Height \ 2, Math.Min(shot.Width, shot.Height) \ 2 - 1)
+    End Function
+
     Private Function Node(ByVal i As Integer) As Point
         Return New Point(CInt(Val(Split(PlotDeclare.PlotNode(i).x, ",")(0))), CInt(Val(Split(PlotDeclare.PlotNode(i).y, ",")(0))))
     End Function
@@ -118,6 +130,56 @@ Public Class DrawingTests
         Assert.Equal(360, box.Width)
         box.Location = New Point(0, UI.Window.MenuCircuit.Height)
         box.Width = 300
+    End Sub
+
+    <Fact>
+    Public Sub RepaintsLeaveTheCircuitDrawn()
+        Dim w = UI.Window()
+        UI.Simulate("dcV 1,0 10", "R 1,2 1k", "R 2,0 1k")
+        Assert.True(RedOnScreen() > 100)
+        w.Left += 20
+        Assert.True(RedOnScreen() > 100, "moved")
+        w.Left -= 20
+        w.Width += 40
+        Assert.True(RedOnScreen() > 100, "resized")
+        w.Width -= 40
+        w.WindowState = FormWindowState.Maximized
+        Assert.True(RedOnScreen() > 100, "maximized")
+        w.WindowState = FormWindowState.Normal
+        w.OpenFileToolStripMenuItem1.PerformClick()
+        Assert.True(RedOnScreen() > 100, "a dialog cancelled")
+    End Sub
+
+    <Fact>
+    Public Sub AnotherWindowClosingLeavesTheBoxWhereTheUserPutIt()
+        Dim w = UI.Window()
+        Dim box = w.GBCircuit
+        box.Location = New Point(30, w.MenuCircuit.Height + 50)
+        Try
+            Dim other As New Form
+            other.Show()
+            UI.WaitFor(Function() Form.ActiveForm Is other)
+            other.Close()
+            UI.WaitFor(Function() Form.ActiveForm Is w)
+            Assert.Equal(New Point(30, w.MenuCircuit.Height + 50), box.Location)
+        Finally
+            box.Location = New Point(0, w.MenuCircuit.Height)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AClickOnThePictureLetsTheWheelZoom()
+        Dim w = UI.Window()
+        UI.Simulate("dcV 1,0 10", "R 1,2 1k", "R 2,0 1k")
+        UI.Mouse("MouseDown", 5, 5)
+        UI.Mouse("MouseUp", 5, 5)
+        ' Under Mono the wheel goes to the focused control.
+        UI.WaitFor(Function() w.ActiveControl Is w.SuPicture)
+        Dim width = w.SuPicture.Width
+        UI.Mouse("MouseWheel", 10, 10, MouseButtons.None, 120)
+        Assert.True(w.SuPicture.Width > width)
+        UI.Mouse("MouseWheel", 10, 10, MouseButtons.None, -120)
+        Assert.Equal(width, w.SuPicture.Width)
     End Sub
 
     <Fact>
