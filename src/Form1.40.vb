@@ -465,8 +465,10 @@ Line99:
 
         OpenFileDialog1.InitialDirectory = CurDir()
         FullPath = (CurDir() & "\" & filename & ".txt")
-        ' Save File writes PathFile, so it must name the new file too, as Open File does.
+        ' Save File writes PathFile, and the Edit menu checks the dialog's FileName, so both name
+        ' the new file too, as Open File does.
         PathFile = FullPath
+        OpenFileDialog1.FileName = FullPath
         Debug.Print("fullpath= " & FullPath)
 
         Dim fs As System.IO.FileStream
@@ -476,9 +478,10 @@ Line99:
         fs = System.IO.File.Create(FullPath)
         fs.Close()
 
-        ' The in-memory circuit list is emptied to match the new empty file.
+        ' The in-memory circuit list and the combo are emptied to match the new empty file.
         SuDeclare.FdataNo = -1
         SuDeclare.FdataIndex = -1
+        FdataComboxNew()
 
         PlotDeclare.PlotInf.PlotNodeAndElement = False
         Me.Text = "CYVOLIO-Circuit Analysis"
@@ -498,6 +501,9 @@ Line99:
     Private Sub FdataComboxNew()
         Dim i As Integer
 
+        ' Under Mono the combo keeps showing the chosen name after a clear unless the selection
+        ' goes first.
+        CircuitComboBox.SelectedIndex = -1
         CircuitComboBox.Items.Clear()
         ' FdataNo of -1 means the list is empty, so the combo stays empty.
         If SuDeclare.FdataNo = -1 Then Exit Sub
@@ -550,10 +556,11 @@ Dir2:
 
         SuDeclare.FdataNo = -1
 
-        ' An empty file leaves FdataNo at -1 and the combo untouched.
+        ' An empty file leaves FdataNo at -1 and the combo emptied.
         If p1.Length <> 0 Then
             FdataSeperate(p1)
-
+        Else
+            FdataComboxNew()
         End If
 
         PlotDeclare.PlotInf.PlotNodeAndElement = False
@@ -581,7 +588,8 @@ Dir2:
 
 
         If s1.Length = 1 And Len(s1(0).Trim) = 0 Then
-
+            ' An empty text holds no circuits.
+            SuDeclare.FdataNo = -1
         Else
             For i = 0 To SuDeclare.FdataNo
                 ' Every record, including the last, needs at least two "+++++" separators, or

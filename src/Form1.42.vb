@@ -520,9 +520,9 @@ Partial Public Class Form1
         Else
             FdataNo = FdataNo + 1
             Fdata(FdataNo, 0) = MYVAL
-            ' The new entry copies columns 1 and 2 from the current entry and only takes the new
-            ' name. The combo box and FdataIndex then switch to it.
-            Fdata(FdataNo, 1) = Fdata(FdataIndex, 1)
+            ' The new entry takes the netlist in the box, as Save File does, and the current entry's
+            ' figure. The combo box and FdataIndex then switch to it.
+            Fdata(FdataNo, 1) = CircuitText.Text
             Fdata(FdataNo, 2) = Fdata(FdataIndex, 2)
             Call FdataComboxNew()
             CircuitComboBox.SelectedIndex = FdataNo

@@ -107,6 +107,68 @@ Public Class FileTests
     End Sub
 
     <Fact>
+    Public Sub DeletingTheLastCircuitLeavesNoneToSave()
+        Dim f = UI.Open("last.txt", Divider)
+        UI.Window.CircuitComboBox.SelectedIndex = 0
+        UI.Answers.Enqueue("OK")
+        UI.Window.DeleteACircuitToolStripMenuItem1.PerformClick()
+        Assert.Empty(UI.Window.CircuitComboBox.Items)
+        UI.Window.SaveFileToolStripMenuItem1.PerformClick()
+        Assert.Equal("", File.ReadAllText(f))
+    End Sub
+
+    <Fact>
+    Public Sub SaveAsANewCircuitTakesTheEditedNetlist()
+        UI.Open("saveas2.txt", Divider)
+        UI.Window.CircuitComboBox.SelectedIndex = 0
+        Dim edited = String.Join(vbLf, Divider.Skip(1)) & vbLf & "R 2,3 1k"
+        UI.Window.CircuitText.Text = edited
+        UI.Answers.Enqueue("edited")
+        UI.Window.SaveAsANewCircuitToolStripMenuItem.PerformClick()
+        Assert.Equal("edited", UI.Window.CircuitComboBox.SelectedItem)
+        Assert.Equal(edited, UI.Window.CircuitText.Text)
+    End Sub
+
+    <Fact>
+    Public Sub NewFileAndAnEmptyFileEmptyTheCombo()
+        UI.Open("two.txt", Divider, Loop1)
+        UI.Window.CircuitComboBox.SelectedIndex = 1
+        UI.Answers.Enqueue("blank")
+        UI.Window.NewFileToolStripMenuItem1.PerformClick()
+        Assert.Empty(UI.Window.CircuitComboBox.Items)
+        Assert.Equal("", UI.Window.CircuitComboBox.Text)
+        UI.Open("two.txt", Divider, Loop1)
+        UI.Window.CircuitComboBox.SelectedIndex = 1
+        File.WriteAllText("empty.txt", "")
+        UI.Open("empty.txt")
+        Assert.Empty(UI.Window.CircuitComboBox.Items)
+        Assert.Equal("", UI.Window.CircuitComboBox.Text)
+    End Sub
+
+    <Fact>
+    Public Sub AfterNewFileTheFigureIsSavedAndFoundAgain()
+        ' The dialog's name as at the start, before any file was opened.
+        UI.Window.OpenFileDialog1.FileName = "OpenFileDialog1"
+        UI.Answers.Enqueue("figures2")
+        UI.Window.NewFileToolStripMenuItem1.PerformClick()
+        UI.Answers.Enqueue("divider")
+        UI.Window.CreatANewCircuitToolStripMenuItem.PerformClick()
+        UI.Window.CircuitText.Text = String.Join(vbLf, Divider.Skip(1))
+        UI.Window.SaveFileToolStripMenuItem1.PerformClick()
+        UI.Window.AnalyszsSimulateToolStripMenuItem.PerformClick()
+        Dim placed = PlotDeclare.PlotNode(0).x
+        UI.Messages.Clear()
+        UI.Window.SaveTheCircuitsFigureToolStripMenuItem.PerformClick()
+        Assert.Empty(UI.Messages)
+        UI.Open("figures2.txt")
+        UI.Window.CircuitComboBox.SelectedIndex = 0
+        UI.Window.AnalyszsSimulateToolStripMenuItem.PerformClick()
+        PlotDeclare.PlotNode(0).x = "999"
+        UI.Window.LoadTheCircuitsFigureToolStripMenuItem1.PerformClick()
+        Assert.Equal(placed.Trim, PlotDeclare.PlotNode(0).x.Trim)
+    End Sub
+
+    <Fact>
     Public Sub TheFigureIsRefusedBeforeAnAnalysisThenSavedLoadedAndDeleted()
         Dim f = UI.Open("figure.txt", Divider)
         UI.Window.CircuitComboBox.SelectedIndex = 0

@@ -31,12 +31,12 @@ Public Module UI
     End Function
 
     ''' <summary>
-    ''' Writes the circuits (name, then netlist lines) as a circuit file and opens it with
-    ''' File > Open. Returns the file's full path.
+    ''' Writes the circuits (name, then netlist lines) as a circuit file, when any are given, and
+    ''' opens it with File > Open. Returns the file's full path.
     ''' </summary>
     Public Function Open(ByVal name As String, ParamArray circuits()() As String) As String
         Dim file As String = Path.GetFullPath(name)
-        IO.File.WriteAllText(file, String.Join("==========" & vbLf, circuits.Select(Function(c) c(0) & vbLf & "+++++" & vbLf & String.Join(vbLf, c.Skip(1)) & vbLf & "+++++" & vbLf)))
+        If circuits.Length > 0 Then IO.File.WriteAllText(file, String.Join("==========" & vbLf, circuits.Select(Function(c) c(0) & vbLf & "+++++" & vbLf & String.Join(vbLf, c.Skip(1)) & vbLf & "+++++" & vbLf)))
         Answers.Enqueue(file)
         Window().OpenFileToolStripMenuItem1.PerformClick()
         Return file
