@@ -53,7 +53,7 @@ Partial Public Class Form1
 
             Step0 = Step0 + delta
 
-            OM(Ni) = InverseLT.TimeDomainValue(Step0)
+            OM(Ni) = InverseLT.TimeDomainValue(Step0 - a.tB)
 
             ' At the first rise the minimum lies within the two steps before it. For example, with
             ' 0..10 and delta 1, a rise at Ni = 4 gives the new interval 2..4 and delta 0.2.
@@ -757,8 +757,9 @@ Partial Public Class Form1
 
         pobde_xy.nYmin = a.nPmin
 
-        ' Places the phase chart below the magnitude chart, ylPhase + 40 px lower.
+        ' Places the phase chart below the magnitude chart, ylPhase + 40 px lower, ylPhase high.
         pobde_xy.y0 = a.y0 + a.ylPhase + 40
+        pobde_xy.yl = a.ylPhase
 
         For Ni = 0 To No
 

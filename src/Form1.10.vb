@@ -127,18 +127,18 @@ Partial Public Class Form1
     End Sub
     Private Function Label2CNo(ByVal Label As Integer) As Integer
         Dim i As Integer
-        For i = 0 To NoElement
+        For i = 0 To NoNode
             If Node(i).Label = Label Then Exit For
         Next
         Label2CNo = Node(i).CNo
     End Function
     ''' <summary>
     ''' Returns the Node index of the first node with this label. When nothing matches, the result
-    ''' is NoElement + 1.
+    ''' is NoNode + 1.
     ''' </summary>
     Private Function Label2NoNode(ByVal Label As Integer) As Integer
         Dim i As Integer
-        For i = 0 To NoElement
+        For i = 0 To NoNode
             If Node(i).Label = Label Then Exit For
         Next
         Label2NoNode = i
@@ -437,12 +437,12 @@ Partial Public Class Form1
                 If Node(Label2NoNode(ele(i).npnBLabel)).Voltage = -1 Then
                     ' The base row is VB - VE = npnVbe, for example VB = VE + 0.7. Both A and b
                     ' are assigned, not added to. The emitter coefficient is entered only while
-                    ' the emitter voltage is unknown.
+                    ' the emitter voltage is unknown; a known emitter voltage goes into b.
                     A(bCno, bCno) = 1
                     If Node(CNo2NoNode(eCno)).Voltage = -1 Then
                         A(bCno, eCno) = -1
                     End If
-                    b(bCno) = ele(i).npnVbe
+                    b(bCno) = ele(i).npnVbe + If(Node(CNo2NoNode(eCno)).Voltage = -1, 0, Node(CNo2NoNode(eCno)).Voltage)
                 End If
                 If TransistorCBorEBconnection(i, ele(i).npnELabel) = False Then
                     Debug.Print(" Ecno= " & eCno)

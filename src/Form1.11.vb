@@ -40,7 +40,7 @@ Partial Public Class Form1
                     If (Node(CNo2NoNode(eCNo)).Voltage = -1) Then
                         A(bCNo, eCNo) = -1
                     End If
-                    b(bCNo) = -ele(iEle).pnpVbe
+                    b(bCNo) = -ele(iEle).pnpVbe + If(Node(CNo2NoNode(eCNo)).Voltage = -1, 0, Node(CNo2NoNode(eCNo)).Voltage)
                 End If
                 If (TransistorCBorEBconnection(iEle, ele(iEle).pnpELabel) = False) Then
                     If (Node(Label2NoNode(ele(iEle).pnpELabel)).Voltage = -1) Then

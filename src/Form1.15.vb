@@ -428,9 +428,9 @@ L3:
             End Select
 
             If changed Then
-                ' Order matters: impedances first, then node numbering, then equations. With -1,
-                ' every ac and dc source is zeroed and only pV and pI stay active.
-                Call comVIRLC2complex(-1, False) '  Change R L C elements to complex and  change ac I,v to complex----------
+                ' Order matters: impedances first, then node numbering, then equations. Only this
+                ' source and ac sources of its frequency stay on, with pV and pI always active.
+                Call comVIRLC2complex(il, False) '  Change R L C elements to complex and  change ac I,v to complex----------
                 comInitialNodeAndElement()
                 comNodeAnalysis() ' create equations
 

@@ -53,7 +53,7 @@ Partial Public Class Form1
                 End If
 Line5:
                 For k = 0 To NoElement
-                    If k <> i And ele(i).nLabel = ele(k).oLabel Then
+                    If k <> i And ele(i).pLabel = ele(k).oLabel Then
                         GoTo Line10
                     End If
                 Next

@@ -315,8 +315,8 @@ Partial Public Class Form1
 				zy.x12 = -zy.w12
 				zy.x21 = -zy.w21
 				zy.x22 = zy.w11
-			Case "Z2H", "Y2H", "H2Z", "G2Y"
-				'z,y------>h
+			Case "Z2H", "Y2G", "H2Z", "G2Y"
+				'z------>h, y------>g
 				'h ---> z, g ----> y
 				zy.temp = zy.w22
 				zy.x11 = zy.d
@@ -385,7 +385,7 @@ Partial Public Class Form1
 				zy.x11 = zy.w12
 				zy.x12 = zy.d
 				zy.x21 = -1
-				zy.x22 = -zy.w21
+				zy.x22 = zy.w21
 			Case "I2H"
 				zy.temp = zy.w11
 				zy.x11 = -zy.w12
@@ -425,7 +425,7 @@ Partial Public Class Form1
 		Dim i, NoBack As Integer
 		
 		j = 4022
-		For i = 0 To NoBack
+		For i = 0 To NoElement
 			ele(i).NameBack = ele(i).Name
 			ele(i).ValueBack = ele(i).Value
 		Next 
@@ -507,7 +507,7 @@ Partial Public Class Form1
 		Dim str1 As String
 		Dim i, NoBack As Integer
 		
-		For i = 0 To NoBack
+		For i = 0 To NoElement
 			ele(i).NameBack = ele(i).Name
 			ele(i).ValueBack = ele(i).Value
 		Next 

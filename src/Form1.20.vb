@@ -20,7 +20,7 @@ Partial Public Class Form1
 
         iVoltageNode1 = 4211
 
-        For i = 0 To i
+        For i = 0 To NoElement
             ele(i).NameBack = ele(i).Name
             ele(i).ValueBack = ele(i).Value
         Next
@@ -88,7 +88,7 @@ Partial Public Class Form1
         iVoltageNode1 = 4111
         iVoltageNode2 = 4122
 
-        For i = 0 To i
+        For i = 0 To NoElement
             ele(i).NameBack = ele(i).Name
             ele(i).ValueBack = ele(i).Value
         Next
@@ -150,7 +150,7 @@ Partial Public Class Form1
         iVoltageNode1 = 4011
         iVoltageNode2 = 4022
 
-        For i = 0 To i
+        For i = 0 To NoElement
             ele(i).NameBack = ele(i).Name
             ele(i).ValueBack = ele(i).Value
         Next
@@ -202,7 +202,7 @@ Partial Public Class Form1
 
         '===========set Sources value and frequency
 
-        For i = 0 To i
+        For i = 0 To NoElement
             ele(i).NameBack = ele(i).Name
             ele(i).ValueBack = ele(i).Value
         Next

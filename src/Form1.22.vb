@@ -169,7 +169,7 @@ FoundL2:
     ''' <summary>
     ''' Returns False when every node has at least two connections. Otherwise it marks unused each
     ''' element with L1 or L2 on the first such node, or with L3 there for npn, pnp and OpAmp, and
-    ''' returns True.
+    ''' returns True when that drops a used element.
     ''' </summary>
     Private Function LaplaceDeleteElement() As Boolean
         Dim i, k As Integer
@@ -185,19 +185,20 @@ FoundL2:
 ' connections.
 cccc:
         For k = 0 To NoElement
-            If Label2NoNode(ele(k).L1) = i Or Label2NoNode(ele(k).L2) = i Then
+            If ele(k).Used And (Label2NoNode(ele(k).L1) = i Or Label2NoNode(ele(k).L2) = i) Then
                 ele(k).Used = False
+                LaplaceDeleteElement = True
             End If
             If ele(k).Name = "npn" Or ele(k).Name = "pnp" Or ele(k).Name = "OpAmp" Then
-                If Label2NoNode(ele(k).L3) = i Then
+                If ele(k).Used And Label2NoNode(ele(k).L3) = i Then
                     Debug.Print(" kasjdfkaskfjskj jjkjkj ")
 
                     ele(k).Used = False
+                    LaplaceDeleteElement = True
                 End If
 
             End If
         Next
-        Return True
     End Function
 
     ''' <summary>
@@ -226,6 +227,7 @@ cccc:
         LaplaceChangeNode2chagne()
 43:
         NoNode = 0
+        Node(0).connectionNo = 0
         For i = 0 To NoElement
             If ele(i).Used Then
                 Node(0).Label = ele(i).L1

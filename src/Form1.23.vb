@@ -428,6 +428,7 @@ Partial Public Class Form1
                     LaplaceFillAb(row, ele(node1No).CcvsCNo1, -ele(node1No).ValueLs / ele(node1No).depZLs, Node(CNo2NoNode(ele(node1No).CcvsCNo1)).VLs)
 
                     LaplaceFillAb(row, ele(node1No).CcvsCNo2, ele(node1No).ValueLs / ele(node1No).depZLs, Node(CNo2NoNode(ele(node1No).CcvsCNo2)).VLs)
+                    Lsb(row) = Lsb(row) + Node(CNo2NoNode(ele(node1No).CNo2)).VLs
 
 
                     If ele(node1No).depName = "L" Then
@@ -456,6 +457,7 @@ Partial Public Class Form1
                     LaplaceFillAb(row, ele(node1No).CcvsCNo1, -ele(node1No).ValueLs / ele(node1No).depZLs, Node(CNo2NoNode(ele(node1No).CcvsCNo1)).VLs)
 
                     LaplaceFillAb(row, ele(node1No).CcvsCNo2, ele(node1No).ValueLs / ele(node1No).depZLs, Node(CNo2NoNode(ele(node1No).CcvsCNo2)).VLs)
+                    Lsb(row) = Lsb(row) - Node(CNo2NoNode(ele(node1No).CNo1)).VLs
 
                     If ele(node1No).depName = "L" Then
                         If Not (ele(node1No).depValueInI = 0) Then

@@ -76,7 +76,7 @@ Partial Public Class Form1
                     ele(i).CLs = NDPZero
                     For k As Integer = 0 To NoElement
                         If Not ele(k).Used Then GoTo 5
-                        If i <> k And (ele(k).Name = "R" Or ele(k).Name = "L" Or ele(k).Name = "C" Or ele(k).Name = "CI" Or ele(k).Name = "LI" Or ele(k).Name = "S") Then
+                        If i <> k And (ele(k).Name = "R" Or ele(k).Name = "L" Or ele(k).Name = "C" Or ele(k).Name = "CI" Or ele(k).Name = "LI" Or ele(k).Name = "S" Or ele(k).Name = "Z") Then
                             If (ele(i).oLabel = ele(k).L1) Then
                                 ele(i).CLs = ele(i).CLs + ((node(Label2NoNode(ele(k).L1)).VLs - node(Label2NoNode(ele(k).L2)).VLs) / ele(k).ValueLs)
                             End If
@@ -150,9 +150,9 @@ Partial Public Class Form1
             If (ele(i).Name = "sV" Or ele(i).Name = "Ccvs" Or ele(i).Name = "Vcvs") Then
                 ele(i).CLs = New NDPolynomial(1.0, "0", "1")
                 ' Each source's current is found by KCL at its L1 node, adding the current of
-                ' every element attached to that node.
+                ' every used element attached to that node.
                 For k As Integer = 0 To NoElement
-                    If i <> k Then
+                    If i <> k And ele(k).Used Then
                         If ele(i).L1 = ele(k).L1 Then
                             Select Case ele(k).Name
                                 Case "R", "C", "L", "Z", "S"

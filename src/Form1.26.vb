@@ -245,9 +245,9 @@ Partial Public Class Form1
 		d4.Print(" d complexed ")
 		d4.PartialFractions()
 		Dim d5 = New NDPolynomial(1, "3", "1,8,18")
-		d4.Print("d5")
-		d4.Print(" d complexed ")
-		d4.PartialFractions()
+		d5.Print("d5")
+		d5.Print(" d complexed ")
+		d5.PartialFractions()
 
 		Dim i1 As InverseLaplace
 		i1 = New InverseLaplace(d5)

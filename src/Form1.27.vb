@@ -66,13 +66,13 @@ iL12:
         Next
 
         For i = 0 To nn
-            If ele(i).L1 = RefGround Then Node(ele(i).L2).Voltage = -ele(i).Value
-            If ele(i).L2 = RefGround Then Node(ele(i).L1).Voltage = ele(i).Value
+            If ele(i).L1 = RefGround Then Node(Label2NoNode(ele(i).L2)).Voltage = -ele(i).Value
+            If ele(i).L2 = RefGround Then Node(Label2NoNode(ele(i).L1)).Voltage = ele(i).Value
             If ele(i).Name = "dcV" Then
                 If ele(i).L1 <> RefGround And ele(i).L2 <> RefGround Then
                     ele(i).SuperNode = True
-                    Node(ele(i).L1).SuperNode = True
-                    Node(ele(i).L2).SuperNode = True
+                    Node(Label2NoNode(ele(i).L1)).SuperNode = True
+                    Node(Label2NoNode(ele(i).L2)).SuperNode = True
                 End If
             End If
         Next i

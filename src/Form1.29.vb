@@ -126,9 +126,9 @@ largestep_1000:
             ele(ElementNo).VconnectedLs = ele(ElementNo).ZconnectedLs / (ele(ElementNo).ZconnectedLs + ele(ElementNo).ZthLs) * ele(ElementNo).VthLs
 
             If (ele(ElementNo).TheveninZtype = "C") And (Val(ele(ElementNo).ValueInI) <> 0) Then
-                ' A capacitor load with a nonzero initial value adds a second term, the same
-                ' divider applied to CDbl(ValueInI).
-                p = ele(ElementNo).ZconnectedLs / (ele(ElementNo).ZconnectedLs + ele(ElementNo).ZthLs) * CDbl(ele(ElementNo).ValueInI)
+                ' A capacitor load with a nonzero initial value V0 adds a second term, the divider
+                ' Zth/(Zc+Zth) applied to its step V0/s.
+                p = ele(ElementNo).ZthLs / (ele(ElementNo).ZconnectedLs + ele(ElementNo).ZthLs) * LaplaceC2Ls(1 / CDbl(ele(ElementNo).ValueInI))
                 ele(ElementNo).VconnectedLs = ele(ElementNo).VconnectedLs + p
             End If
 

@@ -564,7 +564,7 @@ Partial Public Class Form1
                 BasicCircuit = BasicCircuit & "1  0  dcV  10 :"
                 BasicCircuit = BasicCircuit & " 1 2  R 4700 :"
                 BasicCircuit = BasicCircuit & " 2 3  R 470000 :"
-                BasicCircuit = BasicCircuit & " 2 3  npn  0  0.7 3 00  "
+                BasicCircuit = BasicCircuit & " 2 3  npn  0  0.7 300  "
                 '==================================================================================
             Case 18
                 BasicCircuit = BasicCircuit & "1  0  dcV  10 :"
@@ -666,15 +666,16 @@ Partial Public Class Form1
                 ele(i).Value = 0
             End If
         Next
-        ' The port becomes a unit test source at Omega 1. Because every independent source is now
-        ' 0, this is the only thing driving the circuit, and the port current alone gives Zth.
+        ' The port becomes a unit test source at the source's frequency. Because every
+        ' independent source is now 0, this is the only thing driving the circuit, and the port
+        ' current alone gives Zth.
         ele(tNo).Name = "acV"
         ele(tNo).Value = 1
-        ele(tNo).Omega = 1
+        ele(tNo).Omega = ele(NoElementV).Omega
         ele(tNo).Phase = 0
 
         SourceName = "acV"
-        Omega = 1
+        Omega = ele(tNo).Omega
 
         comThevenin(tNo)
 
@@ -693,16 +694,20 @@ Partial Public Class Form1
         ' For example, |Vth| = 12 and Re(Zth) = 4 give 144 / 8 / 4 = 4.5. If Re(Zth) is 0, this
         ' floating-point division yields infinity or NaN rather than throwing.
         MaxPower = (ele(tNo).VthComplex32.Magnitude ^ 2) / 8 / ele(tNo).ZthComplex32.Real
+        ' A dc source's value is no peak amplitude, so the halving is undone for it.
+        Dim dcSource As Boolean = ele(NoElementV).Name = "dcV" Or ele(NoElementV).Name = "dcI"
+        If dcSource Then MaxPower *= 2
 
         Debug.Print("MaxPower= " & NModify(MaxPower))
 
         ' PZComplex32 is taken in series with Zth. When it is zero, this whole block is skipped
         ' and nothing past MaxPower is printed.
         If ele(tNo).PZComplex32 <> 0 Then
-            ' The numerator is the test source value left from the second solve. For example, with
-            ' ValueComplex32 = 1, Zth = 4 and PZ = 4, the result is 1 / 8 = 0.125.
-            ele(tNo).PCComplex32 = ele(tNo).ValueComplex32 / (ele(tNo).ZthComplex32 + ele(tNo).PZComplex32)
-            ele(tNo).PowerComplex32 = ele(tNo).PCComplex32 * ele(tNo).PCComplex32 * ele(tNo).PZComplex32
+            ' The load current is Vth over Zth + PZ. For example, with Vth = 12, Zth = 4 and PZ =
+            ' 4, the result is 12 / 8 = 1.5.
+            ele(tNo).PCComplex32 = ele(tNo).VthComplex32 / (ele(tNo).ZthComplex32 + ele(tNo).PZComplex32)
+            ele(tNo).PowerComplex32 = ele(tNo).PCComplex32 * ele(tNo).PCComplex32.Conjugate * ele(tNo).PZComplex32 / 2
+            If dcSource Then ele(tNo).PowerComplex32 *= 2
 
             Debug.Print("Resistor - Current - Power )")
             Debug.Print(ele(tNo).PZComplex32.ToString & "    " & ele(tNo).PCComplex32.ToString & "    " & ele(tNo).PowerComplex32.ToString)

@@ -215,7 +215,7 @@ Partial Public Class Form1
                     If parts1.Length > 2 Then a.captionY = String2Value(parts1(2))
 
                 Case "CAPTION"
-                    Debug.Print("caption==== " & parts1(1))
+                    If parts1.Length > 1 Then Debug.Print("caption==== " & parts1(1))
                     If parts1.Length > 1 Then a.LabelCaption = parts1(1)
 
                 Case "LABELXY"

@@ -87,7 +87,7 @@ Partial Public Class Form1
                                     p = np.D + Val(Str_R(k)) * np.N
                                     p.roots()
                                     yy = yy + DY
-                                    PlotString("Poles of k =" & Str(Str_R(k)), xx, yy, DY, Color.Blue)
+                                    PlotString("Poles of k =" & Str(Val(Str_R(k))), xx, yy, DY, Color.Blue)
                                     If p.r.Length < 0 Then
                                         GoTo Loop2                              '維持穩定
                                     End If

@@ -243,7 +243,9 @@ Partial Public Class Form1
         ' 根据缓冲io中的设置呈现图像  
         myBuffer.Render()
         ' 将缓冲中的图像输出到窗体(output)上  
-        myBuffer.Render(Me.CreateGraphics)
+        Using g As Graphics = Me.CreateGraphics
+            myBuffer.Render(g)
+        End Using
 
     End Sub
 

@@ -190,7 +190,7 @@ Partial Public Class Form1
                     Istep = Id ^ 2 * xs
                     Dim Vstep As Double
                     Vstep = Id * xs
-                    Select Case b(1).Trim
+                    Select Case b(1).Trim.ToUpper
                         Case "P"
                             a.p(a.No).Y = CType(Istep, Single)
                         Case "V"
@@ -488,12 +488,12 @@ L20:
             ' trough search.
             If MaxFlag = True Then
                 If (a.p(i).Y - a.p(i - 1).Y) < 0 Then
-                    TraceCharacteristicyMax(a, i - 2, i)
+                    TraceCharacteristicyMax(a, Math.Max(i - 2, 0), i)
                     MaxFlag = False
                 End If
             Else
                 If (a.p(i).Y - a.p(i - 1).Y) > 0 Then
-                    TraceCharacteristicyMin(a, i - 2, i)
+                    TraceCharacteristicyMin(a, Math.Max(i - 2, 0), i)
                     MaxFlag = True
                 End If
             End If
@@ -555,12 +555,12 @@ L20:
 
             If MaxFlag = True Then
                 If (a.p(i).Y - a.p(i - 1).Y) < 0 Then
-                    TraceCharacteristicyMax(a, i - 2, i)
+                    TraceCharacteristicyMax(a, Math.Max(i - 2, 0), i)
                     MaxFlag = False
                 End If
             Else
                 If (a.p(i).Y - a.p(i - 1).Y) > 0 Then
-                    TraceCharacteristicyMin(a, i - 2, i)
+                    TraceCharacteristicyMin(a, Math.Max(i - 2, 0), i)
                     MaxFlag = True
                 End If
             End If
@@ -601,8 +601,8 @@ L20:
     End Sub
 
     ''' <summary>
-    ''' Bisects between samples i and i+1 for the time where the response reaches yV, assuming it
-    ''' rises there (below yV at i, above at i+1). It stops within 1e-5 of yV or after 101 halvings;
+    ''' Bisects between samples i and i+1 for the time where the response reaches yV, rising or
+    ''' falling there. It stops within 1e-5 of yV or after 101 halvings;
     ''' t then holds the last midpoint. i = -1 leaves t and M untouched.
     ''' </summary>
     Private Sub TraceCharacteristicT(ByRef a As xyAxisx, ByVal i As Integer, _
@@ -627,15 +627,15 @@ L20:
 
         For k As Integer = 0 To 100
             xMax = (fxMax + gxMax) / 2
-            yMax = ILV.TimeDomainValue(xMax)
+            yMax = ILV.TimeDomainValue(xMax - a.tB)
             If System.Math.Abs(yMax - yV) < 0.00001 Then
                 Exit For
             End If
 
-            If yMax < yV Then
+            ' The end on the same side of yV as the midpoint moves.
+            If (yMax < yV) = (fyMax < yV) Then
                 fxMax = xMax
-            End If
-            If yMax > yV Then
+            Else
                 gxMax = xMax
             End If
         Next
@@ -652,7 +652,7 @@ L20:
                  ByVal i As Integer, ByVal j As Integer, _
                   ByVal yV As Double, ByRef t As Double, ByRef M As Double)
         Dim tstable, ttally As Double
-        If i = -1 Then
+        If i = -1 Or j = -1 Then
             Exit Sub
         End If
         Dim p As New NDPolynomial(a.HsString)
@@ -668,7 +668,7 @@ L20:
 
         For k As Integer = 0 To 100
             xMax = (fxMax + gxMax) / 2
-            yMax = ILV.TimeDomainValue(xMax)
+            yMax = ILV.TimeDomainValue(xMax - a.tB)
             If System.Math.Abs(yMax - yV) < 0.00001 Then
                 Exit For
             End If
@@ -717,7 +717,7 @@ L20:
             dyMax(0) = fyMax
             For i As Integer = 1 To 10
                 ft = ft + Step1
-                dyMax(i) = ILV.TimeDomainValue(ft)
+                dyMax(i) = ILV.TimeDomainValue(ft - a.tB)
 
                 If (dyMax(i) - dyMax(i - 1)) < 0 Then
                     gxMax = ft

@@ -577,8 +577,8 @@ gotType:
                 rDataNo += 1
                 If (a.TimeDelay <> 0.0) Then
                     ' This multiplies by a unit-magnitude factor, which rotates each sample by
-                    ' TimeDelay*Omega and leaves its magnitude unchanged.
-                    Dim DjOmegaExp As New Complex32(Math.Cos(a.TimeDelay * Omega), Math.Sin(a.TimeDelay * Omega))
+                    ' -TimeDelay*Omega (a lag) and leaves its magnitude unchanged.
+                    Dim DjOmegaExp As New Complex32(Math.Cos(a.TimeDelay * Omega), -Math.Sin(a.TimeDelay * Omega))
                     PpJomiga *= DjOmegaExp
                 End If
 
@@ -586,7 +586,7 @@ gotType:
 
 gotPole:
                 If (FlagInsertNearPole = True) Then
-                    Call PlotNyquistInsertNearPole(rDataNo, Omega, Hs)
+                    Call PlotNyquistInsertNearPole(rDataNo, dPoJomega(i), Hs)
                     FlagInsertNearPole = False
                 End If
                 Omega += OmegaChageStep

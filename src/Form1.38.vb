@@ -385,10 +385,9 @@ Partial Public Class Form1
                 End Select
         End Select
 
-        ' A leading minus returns Val at once, and Val stops at the first character that is not
-        ' part of a number, so "-4.7k" gives -4.7.
+        ' A leading minus negates the value of the rest, so "-4.7k" gives -4700.
         If Val(b) < 0 Then
-            TGMkmunp = Val(b) : Exit Function
+            TGMkmunp = -TGMkmunp(Mid(b, 2)) : Exit Function
         End If
 
         ' Digits and "." pass and each "/" is counted; any other character ends with 0 unless it
@@ -436,40 +435,40 @@ Lb1:
                 If Len(b) = 1 Then TGMkmunp = "Null" : Exit Function
                 b3 = Mid(b, 1, Len(b) - 1)
                 If a = "a" Then
-                    tmp = CDbl(b3) * 10 ^ -18
+                    tmp = Val(b3) * 10 ^ -18
                 End If
                 If a = "f" Then
-                    tmp = CDbl(b3) * 10 ^ -15
+                    tmp = Val(b3) * 10 ^ -15
                 End If
                 If a = "p" Then
-                    tmp = CDbl(b3) * 10 ^ -12
+                    tmp = Val(b3) * 10 ^ -12
                 End If
                 If a = "n" Then
-                    tmp = CDbl(b3) * 10 ^ -9
+                    tmp = Val(b3) * 10 ^ -9
                 End If
                 If a = "u" Or a = "μ" Then
-                    tmp = CDbl(b3) * 10 ^ -6
+                    tmp = Val(b3) * 10 ^ -6
                 End If
                 If a = "m" Then
-                    tmp = CDbl(b3) * 10 ^ -3
+                    tmp = Val(b3) * 10 ^ -3
                 End If
                 If a = "k" Or a = "K" Then
-                    tmp = CDbl(b3) * 10 ^ 3
+                    tmp = Val(b3) * 10 ^ 3
                 End If
                 If a = "M" Then
-                    tmp = CDbl(b3) * 10 ^ 6
+                    tmp = Val(b3) * 10 ^ 6
                 End If
                 If a = "G" Then
-                    tmp = CDbl(b3) * 10 ^ 9
+                    tmp = Val(b3) * 10 ^ 9
                 End If
                 If a = "T" Then
-                    tmp = CDbl(b3) * 10 ^ 12
+                    tmp = Val(b3) * 10 ^ 12
                 End If
                 If a = "P" Then
-                    tmp = CDbl(b3) * 10 ^ 15
+                    tmp = Val(b3) * 10 ^ 15
                 End If
                 If a = "E" Then
-                    tmp = CDbl(b3) * 10 ^ 18
+                    tmp = Val(b3) * 10 ^ 18
                 End If
             Case Else
                 ' An unknown last character is dropped by Val, so "5x" gives 5.

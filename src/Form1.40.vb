@@ -543,7 +543,7 @@ Dir2:
         FullPath = OpenFileDialog1.FileName
         ' Takes the last 14 characters, the length of "9999Result.txt", and sends the user back to
         ' the dialog when they match.
-        s1 = Mid(FullPath, Len(FullPath) - 13, 14)
+        s1 = Strings.Right(FullPath, 14)
         If s1 = "9999Result.txt" Then
             MsgBox("9999Result.txt can't be selected !", , "Information")
             GoTo Dir2

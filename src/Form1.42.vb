@@ -399,6 +399,7 @@ Partial Public Class Form1
         ' The text is split on LF alone. Blank or whitespace-only lines are dropped, and trailing
         ' CR characters stay on the kept lines.
         IsplitOK = Split(CircuitString, vbLf)
+        ReDim InfoElement(IsplitOK.Length - 1)
         NoInfo = -1
 
         For n = 0 To IsplitOK.Length - 1

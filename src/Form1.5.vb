@@ -213,7 +213,7 @@ L3:
         ele(TNo).Value = ele(TNo).ValueBack
         '   Attach a resistor (a power) to the circuit
         If ele(TNo).PowerResistor <> 0 Then
-            ele(TNo).PowerCurrent = ele(TNo).TheveninV / (ele(TNo).TheveninR + ele(TNo).Value)
+            ele(TNo).PowerCurrent = ele(TNo).TheveninV / (ele(TNo).TheveninR + ele(TNo).PowerResistor)
             ' Example: PowerCurrent = 2 A into PowerResistor = 5 ohms gives Power = 20 W and VDrop
             ' = 10 V.
             ele(TNo).Power = ele(TNo).PowerCurrent ^ 2 * ele(TNo).PowerResistor

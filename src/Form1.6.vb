@@ -129,7 +129,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Public Function comGetVorIinFdomain(ByRef s As String) As Complex32
+    Public Function comGetVorIinFdomain(ByVal s As String) As Complex32
         Dim parts() As String
         Dim aPower As Double = 0
         Dim v, I As Complex32
@@ -137,8 +137,7 @@ Partial Public Class Form1
 
         ' 1 is neutral as a denominator, so an empty DownString gives H equal to the numerator.
         If s = "" Then Return 1
-        ' s is ByRef, so the caller's string is upper-cased as well, and transfer-function labels
-        ' drawn later appear in capitals.
+        ' s is ByVal, so only this copy is upper-cased and the caller's string keeps its case.
         s = s.ToUpper
         parts = Split(s, "|")
         If s.Length = 0 Then
@@ -497,7 +496,7 @@ Partial Public Class Form1
                     ss = ss & FillStringBank(V2StrAdjp(ele(i).AveragePower), TextN.aPower)
 
                     If PlotInf.ResultText = 0 Then
-                        ss = ss & FillStringBank(Rec2Polar(ele(i).PowerComplex32), TextN.pCurrent)
+                        ss = ss & FillStringBank(Rec2Polar(ele(i).PowerComplex32), TextN.pPower)
                     End If
 
                     If PlotInf.ResultText = 1 Then

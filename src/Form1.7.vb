@@ -107,7 +107,7 @@ Partial Public Class Form1
                 If .ResultText = 0 Then PlotText = PlotText + FillStringBank(Rec2Polar(ele(i).CComplex32), TextN.pCurrent)
                 If .ResultText = 1 Then PlotText = PlotText + FillStringBank(RecForm(ele(i).CComplex32), TextN.cCurrent)
                 PlotText = PlotText + FillStringBank(V2StrAdjp(ele(i).AveragePower), TextN.aPower)
-                If .ResultText = 0 Then PlotText = PlotText + FillStringBank(Rec2Polar(ele(i).PowerComplex32), TextN.pCurrent)
+                If .ResultText = 0 Then PlotText = PlotText + FillStringBank(Rec2Polar(ele(i).PowerComplex32), TextN.pPower)
                 If .ResultText = 1 Then PlotText = PlotText + FillStringBank(RecForm(ele(i).PowerComplex32), TextN.cPower)
                 PlotString(PlotText.Trim, xVoltage, yVoltage, dy, Color.Black)
             Next

@@ -109,7 +109,7 @@ Partial Public Class Form1
             End Select
             ' Blocked elements show "???" instead of a current, and their power is still printed.
             If (ele(i).Block = True) Then
-                sstr += "???"
+                sstr += FillStringBank("???", TextN.Current)
             Else
                 sstr += FillStringBank(V2StrAdj7(ele(i).Current), TextN.Current)
             End If

@@ -160,7 +160,7 @@ AFTERREVIEW:
         Else
             ' Second try with s/(s^2+a0), the transform of cos(omega t), differentiated the same
             ' number of times.
-            ssn = CStr(SinCospOmega) & ",0"
+            ssn = "1,0"
             ND = New NDPolynomial(1, ssn, sss)
             ND.Print("cos TestNDP= ")
             For i = 2 To SinCospPower
@@ -342,7 +342,7 @@ AFTERREVIEW:
             If i <> 0 And c > 0.0 Then s = "+" & s
         End If
         If Dpower(i) > 1 Then
-            s &= "t^" & Trim(V2StrAdj7(Dpower(i) - 1))
+            s &= If(timeMark = 0.0, "t", "(t" & timeMarkString & ")") & "^" & Trim(V2StrAdj7(Dpower(i) - 1))
         End If
         If timeMark = 0.0 Then
             ' Only the constant coefficient is read, so the factor is treated as s+a. The
@@ -363,6 +363,8 @@ AFTERREVIEW:
         ' b = csin(C) c = cos(C)
         Dim a, b, c, d, e, f, g As Double
         Dim s, s1 As String
+        ' A delayed call writes (t-T) wherever t stands.
+        Dim tt As String = If(timeMark = 0.0, "t", "(t" & timeMarkString & ")")
         s = ""
         s1 = ""
         b = TermN(i).p.Coefficients(0)
@@ -392,14 +394,14 @@ AFTERREVIEW:
             Debug.Print(CStr(d) & "  " & CStr(e) & " cosC==== " & CStr(a) & "  " & CStr(g))  '
             If Math.Abs(a) > ErrorTolerance Then
                 s = Trim(V2StrAdj7(a))
-                If V2StrAdj7(-d) <> "0" Then s &= "exp(" & V2StrAdj7(-d) & "t)"
-                s = s & "cos(" & Trim(V2StrAdj7((e))) & "t)"
+                If V2StrAdj7(-d) <> "0" Then s &= "exp(" & V2StrAdj7(-d) & tt & ")"
+                s = s & "cos(" & Trim(V2StrAdj7((e))) & tt & ")"
                 If i <> 0 And a > 0.0 Then s = "+" & s
             End If
             If Math.Abs(g) > ErrorTolerance Then
                 s1 = Trim(V2StrAdj7(g))
-                If V2StrAdj7(-d) <> "0" Then s1 &= "exp(" & V2StrAdj7(-d) & "t)"
-                s1 &= "sin(" & Trim(V2StrAdj7((e))) & "t)"
+                If V2StrAdj7(-d) <> "0" Then s1 &= "exp(" & V2StrAdj7(-d) & tt & ")"
+                s1 &= "sin(" & Trim(V2StrAdj7((e))) & tt & ")"
                 If g > 0.0 Then s1 = "+" & s1
                 s &= s1
             End If
@@ -416,8 +418,8 @@ AFTERREVIEW:
         a = a / e
 
         s1 = Trim(V2StrAdj7(a))
-        If V2StrAdj7(-d) <> "0" Then s1 &= "exp(" & V2StrAdj7(-d) & "t)"
-        s1 &= "sin(" & Trim(V2StrAdj7((e))) & "t)"
+        If V2StrAdj7(-d) <> "0" Then s1 &= "exp(" & V2StrAdj7(-d) & tt & ")"
+        s1 &= "sin(" & Trim(V2StrAdj7((e))) & tt & ")"
         If a > 0.0 Then s1 = "+" & s1
         s &= s1
         Return (s)

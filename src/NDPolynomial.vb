@@ -234,12 +234,12 @@ Public Class NDPolynomial
     End Function
 
     ''' <summary>
-    ''' Ratio of the constant terms. A zero D(0) gives Infinity or NaN from Double division, not an
-    ''' exception.
+    ''' Ratio of the constant terms, times C. A zero D(0) gives Infinity or NaN from Double
+    ''' division, not an exception.
     ''' </summary>
     Public Function dcGain() As Double
         Dim vf As Double
-        vf = N.Term(0) / D.Term(0)
+        vf = C * N.Term(0) / D.Term(0)
         Debug.Print("dcGain== " & vf)
         Return vf
     End Function

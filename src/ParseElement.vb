@@ -134,14 +134,14 @@ Module ParseElement
                 simulate.Transformer = True
                 ' For T and M, the fourth group holds the two node labels and the second group
                 ' holds four coupling labels. Exactly four groups are required.
-                W = Split(q(3), ",")
-                ele.Name = q(0)
-                ele.L1 = W(0)
-                ele.L2 = W(1)
                 If eleNum <> 3 Then
                     ErrorFlagParse = True
                     Exit Sub
                 End If
+                W = Split(q(3), ",")
+                ele.Name = q(0)
+                ele.L1 = W(0)
+                ele.L2 = W(1)
                 ele.TransformerText = changePlotS(q(2))
                 W = Split(q(1), ",")
                 If W.Length <> 4 Then
@@ -158,14 +158,14 @@ Module ParseElement
                 If Not simulate.ac Then
                     simulate.phasor = True
                 End If
-                W = Split(q(3), ",")
-                ele.Name = q(0)
-                ele.L1 = W(0)
-                ele.L2 = W(1)
                 If eleNum <> 3 Then
                     ErrorFlagParse = True
                     Exit Sub
                 End If
+                W = Split(q(3), ",")
+                ele.Name = q(0)
+                ele.L1 = W(0)
+                ele.L2 = W(1)
                 W = Split(q(1), ",")
                 If W.Length <> 4 Then
                     ErrorFlagParse = True

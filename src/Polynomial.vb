@@ -128,7 +128,7 @@ Public Class Polynomial
     End Function
     Function IsOne() As Boolean
         Dim t As Boolean = True
-        If p.Degree <> 0 Then t = False
+        If p.Degree <> 0 Then Return False
         ' Exact comparison, so 0.9999999 is not treated as one.
         If p.Coefficients(0) <> 1 Then t = False
 
@@ -455,7 +455,7 @@ er:
         Dim cc() As Double
         Dim d As Integer
         d = p1.p.Degree
-        cc = p1.p.Coefficients
+        cc = p1.p.Coefficients.Clone
         For i = 0 To d
             cc(i) = -cc(i)
         Next

@@ -13,7 +13,7 @@ Partial Friend Module SuFunction
         ' The end samples weigh 1 and f(1) weighs 4. The loop adds the inner pairs with weights 2
         ' and 4, giving the pattern 1, 4, 2, 4, ..., 4, 1.
         s = f(0) + 4.0# * f(1) + f(n)
-        For i = 1 To CInt((n - 1) / 2)
+        For i = 1 To (n - 1) \ 2
             k = (i - 1) * 2
             s = s + 2.0# * f(2 + k) + 4.0# * f(3 + k)
         Next
@@ -122,7 +122,7 @@ Partial Friend Module SuFunction
         ' With exactly one PI, the text before it is the multiplier and the text after it is not
         ' read, so "2pi" gives 2π. Two or more PI fall through to the ordinary parse.
         If sPi.Length = 2 Then
-            Return String2Value(sPi(0)) * Math.PI
+            Return String2Value(s.Substring(0, sPi(0).Length)) * Math.PI
         End If
         '+++++++++++++++++++++++++++++++++++++++++++++++++++++
         Dim IsDivideSeen As Boolean = False

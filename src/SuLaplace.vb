@@ -150,7 +150,8 @@ s3:
                     Lvector(1) = 1
                     JJJ = 1
                 Case "u", "step"
-                    If JJJ = 0 Then LaplaceSourceSub1(JJJ, Lvector, temp1, FlagDataDevide, flag_digit)
+                    ' After t^, pending digits are the power of a bare t^n.
+                    If JJJ = 0 Or (JJJ = 4 And s.Contains("^")) Then LaplaceSourceSub1(JJJ, Lvector, temp1, FlagDataDevide, flag_digit)
                     CNT_ut = ""
                     JJJ = 2     ' it is the 'u' in the laplce mode
                 Case "e", "s", "c"
@@ -254,8 +255,9 @@ s3:
                     End Select
             End Select
         Next
-        ' Text with no mode letter, such as "5", is stored here as the coefficient alone.
-        If JJJ = 0 Then
+        ' Text with no mode letter, such as "5", is stored here as the coefficient alone, and a
+        ' trailing t^n as the power.
+        If JJJ = 0 Or (JJJ = 4 And s.Contains("^")) Then
             LaplaceSourceSub1(JJJ, Lvector, temp1, FlagDataDevide, flag_digit)
         End If
         LaplaceSourceMM = LaplaceSource2Laplace(Lvector)
@@ -650,6 +652,7 @@ s3:
     Public Function valString(ByVal s As String) As Double
         Dim tempstring, tempstring2 As String
         s = Trim(s)
+        If s.Length = 0 Then Return 0
         tempstring = Mid(s, Len(s), 1)
         tempstring2 = Mid(s, 1, Len(s) - 1)
 
@@ -842,6 +845,8 @@ s1:
         If Not iniC.Contains(",") Then d = "|"
         stemp = Split(iniC, d)
         For i = 0 To stemp.Length - 1
+            ' An empty item, as after a trailing separator, sets no initial value.
+            If stemp(i).Trim = "" Then Continue For
             s1 = ""
             flag = 0
             s2 = ""

@@ -26,6 +26,8 @@ Public Class AcTests
         Assert.Contains("2 5∠0∘", UI.Table("acV 1,0 10cos(1t)", "T 1,0,2,0 2,1 1,2", "R 2,0 1"))
         Assert.Contains("acV 1 0 10cos(1t) 5∠-53.13∘ -15 25∠-126.87∘", UI.Table("acV 1,0 10cos(1t)", "R 1,2 1", "L 2,0 2", "L 3,0 2", "M 2,0,3,0 1 2,3", "R 3,0 1"))
         Assert.Contains("3 20∠-180∘", UI.Table("acV 1,0 10cos(1000t)", "R 1,2 1k", "OpAmp 0,2,3 ideal", "R 2,3 2k"))
+        ' A buffer's output drives the next op-amp's non-inverting input.
+        Assert.Contains("7 2∠0∘", UI.Table("acV 1,0 1cos(1t)", "OpAmp 1,2,2", "R 2,0 1k", "OpAmp 2,4,7", "R 7,4 1k", "R 4,0 1k"))
     End Sub
 
     <Fact>
@@ -61,7 +63,7 @@ Public Class AcTests
     <Fact>
     Public Sub PhasorCircuitWithRmsPolarZAndThevenin()
         Assert.Contains("2 19.639∠-52.34∘", UI.Table("pV 1,0 10,30", "Z 1,2 3+j4", "Z 2,0 -j4", "pI 0,2 1,0"))
-        Assert.Contains("Z 1 2 3+j4 3.333∠30∘ 33.333 55.556∠53.13", UI.Table("pV 1,0 10,30 RMS", "Z 1,2 3+j4", "Z 2,0 -j4"))
+        Assert.Contains("Z 1 2 3+j4 3.333∠30∘ 33.333 55.556∠53.13∘", UI.Table("pV 1,0 10,30 RMS", "Z 1,2 3+j4", "Z 2,0 -j4"))
         Assert.Contains("pV 1 0 1∠-30∘ -4.33 5∠-150∘", UI.Table("pV 1,0 10,0", "Z 1,0 10,30"))
         Dim t = UI.Table("pV 1,0 10,0", "Z 1,2 4", "Z 2,0 j4", "THEVENIN 2,0 2")
         Assert.Contains("Current = ( 1.5, 0.5) = 1.581∠18.43∘", t)

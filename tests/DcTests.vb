@@ -8,6 +8,8 @@ Public Class DcTests
         Assert.Contains("R 1 2 1k 5m 25m", t)
         Assert.Contains("R 2 0 1k 5m 25m", t)
         Assert.Contains("dcV 1 0 10 5m -50m", t)
+        ' More than 101 lines, most of them remarks.
+        Assert.Contains("2 5", UI.Table(Enumerable.Repeat("' remark", 101).Concat({"dcV 1,0 10", "R 1,2 1k", "R 2,0 1k"}).ToArray))
     End Sub
 
     <Fact>
@@ -65,6 +67,9 @@ Public Class DcTests
         t = UI.Table("dcV 1,0 10 SELECTED", "R 1,2 1k", "R 2,0 1k", "dcI 0,2 10m")
         Assert.EndsWith("Selected", UI.Window.Text)
         Assert.Contains("2 5", t)
+        ' The plotted quantity may be written in lower case: P = (5/700)^2 * 200 at R = 200.
+        UI.Simulate("dcV 1,0 10", "R 1,2 1k", "R 2,0 1k", "THEVENIN 2,0 500", "PLOT Thevenin,p,100,2000 TRACET,100,2000,19")
+        Assert.Equal(0.0102, SuDeclare.xyT(0).p(1).Y, 4)
     End Sub
 
     <Fact>
@@ -74,5 +79,7 @@ Public Class DcTests
         UI.Window.CircuitText.Text = ""
         UI.Window.AnalyszsSimulateToolStripMenuItem.PerformClick()
         Assert.Equal({"FOO 1,2 3 ? ", "Please Select a Circuit First !"}, UI.Messages)
+        UI.Simulate("T 1,0,2,0 2,1")
+        Assert.Equal({"T 1,0,2,0 2,1"}, UI.Messages)
     End Sub
 End Class

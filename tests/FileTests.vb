@@ -23,6 +23,9 @@ Public Class FileTests
         UI.Open("two.txt", Divider, Loop1)
         Assert.Contains("9999Result.txt can't be selected !", UI.Messages)
         Assert.Equal({"divider", "loop"}, UI.Window.CircuitComboBox.Items.Cast(Of String))
+        ' A path shorter than the result file's name.
+        File.Delete(UI.Open("/tmp/a.txt", Divider))
+        Assert.Equal({"divider"}, UI.Window.CircuitComboBox.Items.Cast(Of String))
     End Sub
 
     <Fact>

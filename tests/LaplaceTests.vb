@@ -24,6 +24,28 @@ Public Class LaplaceTests
         UI.Simulate("sV 1,0 10u(t)", "R 1,2 1k", "C 2,0 1m,4", "PLOT V,2 TRACET,0,5,100|Y,-12,12")
         Assert.Equal(4, At(0), 3)
         Assert.Equal(10 - 6 * Math.Exp(-5), At(5), 3)
+        UI.Simulate("sV 1,0 10u(t)", "R 1,0 1", "PLOT V,1,0 TRACET,0,2,100|RMS,1")
+        Assert.Equal(10, SuDeclare.xyT(0).RMS, 6)
+    End Sub
+
+    <Fact>
+    Public Sub PowersOfTAndACcvsBesideAKnownNode()
+        Assert.Contains("1 [3t^2]u(t)", UI.Table("sV 1,0 3t^2u(t)", "R 1,0 1"))
+        Assert.Contains("2 [5]u(t)", UI.Table("sV 1,0 10u(t)", "R 1,3 1", "R 3,0 1", "sV 0,4 5u(t)", "Ccvs 2,4 2,R,1,3,1", "R 2,0 1"))
+    End Sub
+
+    <Fact>
+    Public Sub DanglingElementsAreDropped()
+        Dim t = UI.Table("R 9,1 1", "R 2,1 1", "sV 1,0 1u(t)", "R 1,0 1")
+        Assert.DoesNotContain("2 [1]u(t)", t)
+        Assert.Contains("sV 1 0 1u(t) [1]u(t)", t)
+        ' With nothing left, Ok on the question goes on once.
+        UI.Open("circuit.txt", {"circuit", "sV 1,0 1u(t)", "R 1,2 1"})
+        UI.Window.CircuitComboBox.SelectedIndex = 0
+        UI.Messages.Clear()
+        UI.Answers.Enqueue("OK")
+        UI.Window.AnalyszsSimulateToolStripMenuItem.PerformClick()
+        Assert.Equal({"No any Element is used ! Continue ?"}, UI.Messages)
     End Sub
 
     <Fact>
@@ -102,8 +124,10 @@ Public Class LaplaceTests
             Assert.Equal(2, At(0), 3)
             Assert.Equal(2 * Math.Exp(-3), At(1), 3)
         Next
-        UI.Simulate("INTIDIFFEQ yy ddf+3df+2f=u(t) f(0)=1,df(0)=0", "PLOT yy TRACET,0,5,100|Y,0,2")
-        Assert.Equal(0.5 + Math.Exp(-2.5) - 0.5 * Math.Exp(-5), At(2.5), 3)
+        For Each line In {"INTIDIFFEQ yy ddf+3df+2f=u(t) f(0)=1,df(0)=0", "INTIDIFFEQ yy ddf+3df+2f=u(t) f(0)=1,df(0)=0,"}
+            UI.Simulate(line, "PLOT yy TRACET,0,5,100|Y,0,2")
+            Assert.Equal(0.5 + Math.Exp(-2.5) - 0.5 * Math.Exp(-5), At(2.5), 3)
+        Next
     End Sub
 
     <Fact>
@@ -111,8 +135,13 @@ Public Class LaplaceTests
         UI.Simulate("H(S) G (1)/(1,1)", "BODE G X,-1,2,1,LOG|SWEEPW,-1,2,30,LOG")
         Assert.Equal(0.7071, SuDeclare.Bode(0).yHcom(10).Magnitude, 4)
         Assert.Equal(-45, SuDeclare.Bode(0).yHcomPhase(10), 3)
-        UI.Simulate("H(S) G (1)/(1,1)", "PLOTNYQUIST G SWEEPW|-10|10|200,X|-1|1")
-        Assert.True(SuDeclare.xyT(0).FlagHadData)
+        UI.Simulate("H(S) G (1)/(1,1)", "PLOTNYQUIST G SWEEPW|-10|10|200,X|-1|1,TIMEDELAY|1")
+        ' The first sample, at w = -10, is 1/(1-10j) lagged by e^(10j).
+        Assert.Equal(0.0456, Nyquist(0, 0), 4)
+        Assert.Equal(-0.0885, Nyquist(0, 1), 4)
+        ' Poles at ±j0.15 lie between two samples; the detour about them runs off to large values.
+        UI.Simulate("H(S) G (1)/(1,0,0.0225)", "PLOTNYQUIST G SWEEPW|-10|10|200,X|-1|1")
+        Assert.Contains(Enumerable.Range(0, Nyquist.GetLength(0)), Function(i) Math.Abs(Nyquist(i, 0)) > 100000.0)
     End Sub
 
     <Fact>
@@ -132,15 +161,32 @@ Public Class LaplaceTests
         Assert.Equal(20 * Math.Exp(-2), At(2), 3)
         UI.Simulate("H(S) G (1)/(1,2,1.0001)", "PLOT G TRACET,0,4,8")
         Assert.Equal(100 * Math.Exp(-2) * Math.Sin(0.02), At(2), 4)
+        ' (s^2-4)/(s^2+4)^2 is t cos(2t).
+        UI.Simulate("H(S) G (1,0,-4)/(1,0,8,0,16)", "PLOT G TRACET,0,5,100")
+        Assert.Equal(Math.Cos(2), At(1), 3)
         Dim t = UI.Table("sV 1,0 1u(t)", "R 1,2 1", "C 2,0 1", "Vcvs 3,0 1,2,0", "R 3,4 1", "C 4,0 1", "Vcvs 5,0 1,4,0", "R 5,6 1", "C 6,0 1")
         Assert.Contains("6 [-1/2t^2exp(-1t)-1t^1exp(-1t)-1exp(-1t)+1]u(t)", t)
         Assert.Contains("R 5 6 1 [1/2t^2exp(-1t)]u(t)", t)
     End Sub
 
     <Fact>
+    Public Sub StepCharacteristicsOfATraceStartingLater()
+        UI.Simulate("H(S) G (1)/(1,1,0)", "PLOT G TRACET,1,6,500|STEPPOINTS")
+        Assert.Equal(1 + Math.Log(1 / 0.9), SuDeclare.xyT(0).ct01, 3)
+        Assert.Equal(1 + Math.Log(2), SuDeclare.xyT(0).ct05, 3)
+        ' A response that falls from its first sample.
+        UI.Simulate("H(S) G (1)/(1,1)", "PLOT G TRACET,1,6,500|STEPPOINTS")
+        Assert.Equal(Math.Exp(-1), At(2), 3)
+    End Sub
+
+    Private Function Nyquist() As Double(,)
+        Return CType(GetType(Form1).GetField("Rdata", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(UI.Window), Double(,))
+    End Function
+
+    <Fact>
     Public Sub RootLocusRunsFromThePoles()
         UI.Simulate("H(S) G (1)/(1,3,2,0)", "PLOTRLOCUS G TRACEK|0.1|100,X|-4|1,Y|-3|3")
-        Dim r = CType(GetType(Form1).GetField("Rdata", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(UI.Window), Double(,))
+        Dim r = Nyquist()
         Assert.Equal({-2.0, -1.0, 0.0}, {r(0, 0), r(1, 0), r(2, 0)}.Select(Function(x) Math.Round(x, 6)).OrderBy(Function(x) x))
         ' At k = 6 two branches cross the imaginary axis at ±j√2.
         Assert.Contains(Enumerable.Range(0, r.GetLength(0)), Function(i) Math.Abs(r(i, 0)) < 0.05 And Math.Abs(r(i, 1) - Math.Sqrt(2)) < 0.05)
@@ -156,5 +202,8 @@ Public Class LaplaceTests
         Assert.Equal(0, At(0.5), 2)
         Dim t = UI.Table("H(S) G (1)/(1,1)", "PRINT G POLES,ZEROS,K|2,C")
         Assert.Equal({"Poles:", "(-1 , 0)", "Poles of k = 2", "(-3 , 0)"}, t.SkipWhile(Function(l) l <> "Poles:").Take(4))
+        ' A gain that is no number gives the open-loop poles.
+        t = UI.Table("H(S) G (1)/(1,1)", "PRINT G K|abc")
+        Assert.Equal({"Poles of k = 0", "(-1 , 0)"}, t.SkipWhile(Function(l) l <> "Poles of k = 0").Take(2))
     End Sub
 End Class
