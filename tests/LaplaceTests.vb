@@ -177,6 +177,9 @@ Public Class LaplaceTests
         ' A response that falls from its first sample.
         UI.Simulate("H(S) G (1)/(1,1)", "PLOT G TRACET,1,6,500|STEPPOINTS")
         Assert.Equal(Math.Exp(-1), At(2), 3)
+        ' A peak and a trough outside the 1% band: it settles where it falls through 1.01.
+        UI.Simulate("H(S) G (1)/(1,0.6,1,0)", "PLOT G TRACET,0,7,500|STEPPOINTS")
+        Assert.Equal(5.2116, SuDeclare.xyT(0).ct001, 3)
     End Sub
 
     Private Function Nyquist() As Double(,)
