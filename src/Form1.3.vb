@@ -666,12 +666,11 @@ Partial Public Class Form1
                 ele(i).Value = 0
             End If
         Next
-        ' The port becomes a unit test source at the source's frequency. Because every
-        ' independent source is now 0, this is the only thing driving the circuit, and the port
-        ' current alone gives Zth.
+        ' The port becomes a unit test source, keeping the source's frequency from the first solve.
+        ' Because every independent source is now 0, this is the only thing driving the circuit,
+        ' and the port current alone gives Zth.
         ele(tNo).Name = "acV"
         ele(tNo).Value = 1
-        ele(tNo).Omega = ele(NoElementV).Omega
         ele(tNo).Phase = 0
 
         SourceName = "acV"
