@@ -412,18 +412,18 @@ iL12:
         d2.PartialFractions()
         ilpd2 = New InverseLaplace(d2)
         ilpd2.TimeDomainPrint()
-        ' Constant 2x2 and 3x3 matrices exercise Module2.InverseA, and its result is printed under
-        ' the label adjA.
+        ' Constant 2x2 and 3x3 matrices exercise NDPolynomialMatrix.InverseA, and its result is
+        ' printed under the label adjA.
         Dim matv(1, 1) As NDPolynomial
         Dim madjv(1, 1) As NDPolynomial
         matv(0, 0) = New NDPolynomial(1)
         matv(0, 1) = New NDPolynomial(1)
         matv(1, 0) = New NDPolynomial(2)
         matv(1, 1) = New NDPolynomial(-1)
-        Module2.PrintNDPMatrix("a", matv)
-        Module2.InverseA(matv, madjv)
+        NDPolynomialMatrix.PrintNDPMatrix("a", matv)
+        NDPolynomialMatrix.InverseA(matv, madjv)
 
-        Module2.PrintNDPMatrix("adjA", madjv)
+        NDPolynomialMatrix.PrintNDPMatrix("adjA", madjv)
 
         Dim matv3x3(2, 2) As NDPolynomial
         Dim madjv3x3(2, 2) As NDPolynomial
@@ -436,10 +436,10 @@ iL12:
         matv3x3(2, 0) = New NDPolynomial(1)
         matv3x3(2, 1) = New NDPolynomial(3)
         matv3x3(2, 2) = New NDPolynomial(-3)
-        Module2.PrintNDPMatrix("a1", matv3x3)
-        Module2.InverseA(matv3x3, madjv3x3)
+        NDPolynomialMatrix.PrintNDPMatrix("a1", matv3x3)
+        NDPolynomialMatrix.InverseA(matv3x3, madjv3x3)
 
-        Module2.PrintNDPMatrix("adjA", madjv3x3)
+        NDPolynomialMatrix.PrintNDPMatrix("adjA", madjv3x3)
 
         Dim e1, e2, e7, e9, e10 As NDPolynomial
         Dim ilpe1 As InverseLaplace

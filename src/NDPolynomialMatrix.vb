@@ -3,7 +3,7 @@ Imports MathNet.Numerics
 Imports System.Numerics
 
 
-Module Module2
+Module NDPolynomialMatrix
 
     ''' <summary>
     ''' Wraps the given coefficients in a Math.NET Polynomial, constant term first, so pod2p(1,
