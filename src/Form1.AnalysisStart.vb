@@ -278,10 +278,10 @@ Partial Public Class Form1
                 ' The two tests are separate Ifs, so an existing M element with both ac and phasor
                 ' set is converted twice.
                 If simulate.ac Then
-                    Call comTramsFormaerM(i)
+                    Call comTransformerM(i)
                 End If
                 If simulate.phasor Then
-                    Call phasorTramsFormaerM(i)
+                    Call phasorTransformerM(i)
                 End If
             End If
         Next
@@ -333,7 +333,7 @@ Partial Public Class Form1
                     ele(i).ValueComplex32 = comRIdecode(M)
                     ele(i).ValueText = M
                     ele(i).Value = ele(i).ValueComplex32.Real           'not correct
-                    Call comTramsFormaerM(i)
+                    Call comTransformerM(i)
                 ElseIf simulate.phasor Then
                     ' In phasor mode the windings are written as impedances jL and the mutual
                     ' value also gets a "j" prefix. If neither ac nor phasor is set, the T element
@@ -352,7 +352,7 @@ Partial Public Class Form1
                     ele(i).ValueComplex32 = comRIdecode(M)
                     ele(i).ValueText = M
                     ele(i).Value = ele(i).ValueComplex32.Real           'not correct
-                    Call phasorTramsFormaerM(i)
+                    Call phasorTransformerM(i)
                 Else
 
 
@@ -491,7 +491,7 @@ Partial Public Class Form1
     End Sub
 
     '*********************************************************************************************************  MENU start 
-    Private Sub AnalyszsSimulateToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AnalyszsSimulateToolStripMenuItem.Click
+    Private Sub AnalysisSimulateToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AnalysisSimulateToolStripMenuItem.Click
         NewVersion = True
         ResultText = ""
         ResultTextFlag = True

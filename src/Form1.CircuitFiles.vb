@@ -100,7 +100,7 @@ Partial Public Class Form1
             FigNodeContent = FigNodeContent + PlotNode(i).eleNo + "#"
             ' Str puts a leading space before non-negative numbers; the loader's CType and Val
             ' conversions accept it.
-            FigNodeContent = FigNodeContent + Str(PlotNode(i).PlotType) + "," + Str(PlotNode(i).Lable) + "," + Str(PlotNode(i).ConnNo) + "," + Str(PlotNode(i).Width) + "," + Str(PlotNode(i).Ox) + "," + Str(PlotNode(i).Oy) + "#"
+            FigNodeContent = FigNodeContent + Str(PlotNode(i).PlotType) + "," + Str(PlotNode(i).Label) + "," + Str(PlotNode(i).ConnNo) + "," + Str(PlotNode(i).Width) + "," + Str(PlotNode(i).Ox) + "," + Str(PlotNode(i).Oy) + "#"
             ' Two fixed "--- " fields keep each node record at eight '#' fields; the loader reads
             ' them but does not use them.
             FigNodeContent = FigNodeContent + "--- #"
@@ -160,7 +160,7 @@ Partial Public Class Form1
             ' Validation runs over every node before any is changed, so a mismatch leaves the
             ' current layout untouched; it exits without a message when a node has the same label
             ' but a different connection count.
-            If PlotNode(j).Lable = CType(ss1(1), Double) And PlotNode(j).ConnNo <> CType(ss1(2), Double) Then
+            If PlotNode(j).Label = CType(ss1(1), Double) And PlotNode(j).ConnNo <> CType(ss1(2), Double) Then
                 Exit Sub
             End If
         Next
@@ -174,7 +174,7 @@ Partial Public Class Form1
             current = fir(5)
             ss1 = Split(current, ",")
             PlotNode(j).PlotType = CType(ss1(0), suCType)
-            PlotNode(j).Lable = CType(ss1(1), Integer)
+            PlotNode(j).Label = CType(ss1(1), Integer)
             PlotNode(j).ConnNo = CType(ss1(2), Integer)
             PlotNode(j).Width = CType(ss1(3), Integer)
             PlotNode(j).Ox = CType(ss1(4), Integer)

@@ -184,14 +184,14 @@ Partial Public Class Form1
         MeUpdate()
 
     End Sub
-    Private Sub PlotInfNode(ByVal eleNo As Integer, ByVal Lable As Integer, ByRef cNo As Integer)
+    Private Sub PlotInfNode(ByVal eleNo As Integer, ByVal Label As Integer, ByRef cNo As Integer)
         'routine is working together with AllPLotComponents,it is basically for same location to display vopltage
 
         Dim dyy, connNo, i As Integer
 
 
         ' A terminal labelled PlotNull is unused and creates no node.
-        If Lable = PlotNull Then Exit Sub
+        If Label = PlotNull Then Exit Sub
 
         dyy = -30
         connNo = 0
@@ -203,7 +203,7 @@ Partial Public Class Form1
             PlotNode(PlotNodeNo).x = Str(PlotInf.Ox)
             PlotNode(PlotNodeNo).y = Str(PlotInf.Oy)
             PlotNode(PlotNodeNo).eleNo = Str(eleNo)
-            PlotNode(PlotNodeNo).Lable = Lable
+            PlotNode(PlotNodeNo).Label = Label
             PlotNode(PlotNodeNo).ConnNo = 0
             cNo = 0 ' fist is 0.
 
@@ -212,7 +212,7 @@ Partial Public Class Form1
         Else
 
             For i = 0 To PlotNodeNo
-                If PlotNode(i).Lable = Lable Then
+                If PlotNode(i).Label = Label Then
                     'point find
                     PlotNode(i).eleNo = PlotNode(i).eleNo & "," & Str(eleNo)
                     ' selfC1 and selfC2 pair up consecutive connection indices. After three
@@ -246,7 +246,7 @@ Partial Public Class Form1
             ' New node placement with the defaults: label 0 goes to (370, 400). Node index 2 goes
             ' to (460, 190). From index 4 the vertical step is -30 instead of -70, so index 5 goes
             ' to (550, 180).
-            If Lable = 0 Then
+            If Label = 0 Then
                 PlotNode(PlotNodeNo).x = Str(PlotInf.Ox - PlotInf.dx)
                 PlotNode(PlotNodeNo).y = Str(PlotInf.Oy - PlotInf.dy)
                 PlotNode(PlotNodeNo).Ox = PlotInf.Ox - PlotInf.dx
@@ -264,7 +264,7 @@ Partial Public Class Form1
             End If
 
             PlotNode(PlotNodeNo).eleNo = Str(eleNo)
-            PlotNode(PlotNodeNo).Lable = Lable
+            PlotNode(PlotNodeNo).Label = Label
             PlotNode(PlotNodeNo).ConnNo = 0
             cNo = 0
 
@@ -324,7 +324,7 @@ Partial Public Class Form1
             ' ConnNo of -1 marks an unused node slot.
             PlotNode(i).ConnNo = -1
             PlotNode(i).eleNo = ""
-            PlotNode(i).Lable = PlotNull
+            PlotNode(i).Label = PlotNull
             PlotNode(i).x = ""
             PlotNode(i).y = ""
             PlotNode(i).selfC1 = ""

@@ -219,7 +219,7 @@ L3:
         ' the PlotNode position. ToUpper lets "b" match too.
         For i = 0 To NoElement
             For jj = 0 To PlotNodeNo
-                If ele(i).L2 = PlotNode(jj).Lable And ele(i).Name.ToUpper = "B" Then
+                If ele(i).L2 = PlotNode(jj).Label And ele(i).Name.ToUpper = "B" Then
                     Node(jj).MultiIn += 1
                 End If
             Next
@@ -227,7 +227,7 @@ L3:
 
         For i = 0 To NoElement
             For jjj = 0 To PlotNodeNo
-                If ele(i).L2 = PlotNode(jjj).Lable And ele(i).Name.ToUpper = "B" Then
+                If ele(i).L2 = PlotNode(jjj).Label And ele(i).Name.ToUpper = "B" Then
                     Debug.Print("i==  " & i & "   jjj= " & jjj & "   node(j).multinIn==  " & Node(jjj).MultiIn)
                     ' Every B that shares its L2 node with another B gets L2Sign True; for
                     ' example, two B ending at one node both get it. L2Sign is never set back to

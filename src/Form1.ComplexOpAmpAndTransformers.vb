@@ -285,7 +285,7 @@ Line10:
     ''' series with each coupled coil. ele(M) is reparsed as the first source and the second is
     ''' appended, so NoElement grows by one and IncNode by two.
     ''' </summary>
-    Private Sub comTramsFormaerM(ByVal M As Integer)
+    Private Sub comTransformerM(ByVal M As Integer)
         Dim j, a, b, c, d, e, f, g, iM1, iCoil1, iCoil2, t As Integer
         Dim ValM1, ValM2, M1 As Double
         Dim TxtM1, buf As String
@@ -421,10 +421,10 @@ Line1:
 #Region "PhasorTrans"
 
     ''' <summary>
-    ''' Phasor-domain form of comTramsFormaerM. The coils are Z elements, and each source carries
+    ''' Phasor-domain form of comTransformerM. The coils are Z elements, and each source carries
     ''' the coil's impedance text instead of an L value. No M2RLC tag is set here.
     ''' </summary>
-    Private Sub phasorTramsFormaerM(ByVal M As Integer)
+    Private Sub phasorTransformerM(ByVal M As Integer)
         Dim j, a, b, c, d, e, f, g, iM1, iCoil1, iCoil2, t As Integer
         Dim M1 As Double
         Dim TxtM1, buf As String

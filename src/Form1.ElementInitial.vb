@@ -150,7 +150,7 @@ Partial Public Class Form1
         End Select
 
         n1.Print("Combine=== ")
-        Return n1.Coeffieients2String
+        Return n1.Coefficients2String
 
     End Function
 #End Region

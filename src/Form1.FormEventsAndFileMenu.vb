@@ -9,7 +9,7 @@ Partial Public Class Form1
 
         If SuDeclare.xyTNo > -1 Then
             For i = 0 To SuDeclare.xyTNo
-                PlotXYTRaceFocus(SuDeclare.xyT(i), i, True)
+                PlotXYTraceFocus(SuDeclare.xyT(i), i, True)
             Next
         End If
 
@@ -519,7 +519,7 @@ Line99:
 
     End Sub
 
-    Private Sub FdadaInitial()
+    Private Sub FdataInitial()
         Dim i As Integer
 
         ' Clears rows 0 to 50, so Fdata must have at least 51 rows.

@@ -444,7 +444,7 @@ Partial Public Class Form1
             s0 = A4(5)
             A5 = Split(s0, ",")
             PlotNode(i).PlotType = A5(0)
-            PlotNode(i).Lable = A5(1)
+            PlotNode(i).Label = A5(1)
             PlotNode(i).ConnNo = A5(2)
             PlotNode(i).Width = A5(3)
             PlotNode(i).Ox = A5(4)

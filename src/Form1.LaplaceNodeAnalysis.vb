@@ -321,7 +321,7 @@ Partial Public Class Form1
         For node1No = 0 To NoNode
             Debug.Print("    ")
             Debug.Print("No   L   Cno   sVoltage  ================================ ")
-            Debug.Print(node1No & "    " & Node(node1No).Label & "   " & Node(node1No).CNo & "    " & Node(node1No).VLs.Coeffieients2String)
+            Debug.Print(node1No & "    " & Node(node1No).Label & "   " & Node(node1No).CNo & "    " & Node(node1No).VLs.Coefficients2String)
             lapVc = New InverseLaplace(Node(node1No).VLs)
             Node(node1No).tVoltage = lapVc.TimeDomainString(timeMark)
             Debug.Print(Node(node1No).tVoltage)

@@ -66,7 +66,7 @@ Partial Public Class Form1
         For i = 0 To NoElement
             ele(i).SuperNode = False
         Next
-        LaplaceChangeNode2chagne()
+        LaplaceChangeNode2change()
         NoNode = 0
         ' The table is seeded from element 0 whether or not that element is used.
         Node(0).Label = ele(0).L1
@@ -122,7 +122,7 @@ FoundL2:
         Debug.Print("=====  Information for Nodes  ====== ")
         Debug.Print("No  L  Cno  Voltage              Super  Under  npn  pnp OpAmp Connection")
         For k = 0 To NoNode
-            Debug.Print(k & "   " & Node(k).Label & "   " & Node(k).CNo & "   " & Node(k).VLs.Coeffieients2String & "      " & Node(k).SuperNode & "   " & Node(k).UnderNode & "   " & Node(k).npnNode & "  " & Node(k).pnpNode & "  " & Node(k).OpAmpNode & "   " & Node(k).connectionNo)
+            Debug.Print(k & "   " & Node(k).Label & "   " & Node(k).CNo & "   " & Node(k).VLs.Coefficients2String & "      " & Node(k).SuperNode & "   " & Node(k).UnderNode & "   " & Node(k).npnNode & "  " & Node(k).pnpNode & "  " & Node(k).OpAmpNode & "   " & Node(k).connectionNo)
         Next
         Debug.Print("===== Information for Elements ===== ")
         For i = 0 To NoElement
@@ -224,7 +224,7 @@ cccc:
         For i = 0 To NoElement
             ele(i).SuperNode = False
         Next
-        LaplaceChangeNode2chagne()
+        LaplaceChangeNode2change()
 43:
         NoNode = 0
         Node(0).connectionNo = 0
@@ -311,7 +311,7 @@ FoundL3:
         Debug.Print("=====  Information for Nodes  ====== ")
         Debug.Print("No  L  Cno  Voltage              Super  Under  npn  pnp OpAmp Connection")
         For k = 0 To NoNode
-            Debug.Print(k & "   " & Node(k).Label & "   " & Node(k).CNo & "   " & Node(k).VLs.Coeffieients2String & "      " & Node(k).SuperNode & "   " & Node(k).UnderNode & "   " & Node(k).npnNode & "  " & Node(k).pnpNode & "  " & Node(k).OpAmpNode & "   " & Node(k).connectionNo)
+            Debug.Print(k & "   " & Node(k).Label & "   " & Node(k).CNo & "   " & Node(k).VLs.Coefficients2String & "      " & Node(k).SuperNode & "   " & Node(k).UnderNode & "   " & Node(k).npnNode & "  " & Node(k).pnpNode & "  " & Node(k).OpAmpNode & "   " & Node(k).connectionNo)
         Next
         Debug.Print("===== Information for Elements ===== ")
         For i = 0 To NoElement

@@ -497,7 +497,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub LaplaceChangeNode2chagne()
+    Private Sub LaplaceChangeNode2change()
         Dim i As Integer
         Dim j As Integer
 
@@ -523,8 +523,8 @@ Partial Public Class Form1
             If SuDeclare.ele(j).Name.ToUpper = "OPAMP" Then
                 Debug.Print(" change  i= " & j & " name= " & SuDeclare.ele(j).Name)
             Else
-                Debug.Print("dfsd Name=== " + SuDeclare.ele(j).Name.ToUpper() + "    " + SuDeclare.ele(j).ValueLs.Coeffieients2String)
-                Debug.Print(" change  i= " & j & " name= " & SuDeclare.ele(j).Name + "  value= " + SuDeclare.ele(j).ValueLs.Coeffieients2String + "  L1= " + CStr(SuDeclare.ele(j).L1) + "  L2= " + CStr(SuDeclare.ele(j).L2))
+                Debug.Print("dfsd Name=== " + SuDeclare.ele(j).Name.ToUpper() + "    " + SuDeclare.ele(j).ValueLs.Coefficients2String)
+                Debug.Print(" change  i= " & j & " name= " & SuDeclare.ele(j).Name + "  value= " + SuDeclare.ele(j).ValueLs.Coefficients2String + "  L1= " + CStr(SuDeclare.ele(j).L1) + "  L2= " + CStr(SuDeclare.ele(j).L2))
 
             End If
 

@@ -212,7 +212,7 @@ Partial Public Class Form1
         If e.Button = Windows.Forms.MouseButtons.Right Then
             If xyTNo > -1 Then
                 For i = 0 To xyTNo
-                    PlotXYTRaceFocus(xyT(i), i, False)
+                    PlotXYTraceFocus(xyT(i), i, False)
                 Next
             End If
         End If
@@ -277,7 +277,7 @@ Partial Public Class Form1
             End If
         End If
     End Sub
-    Private Sub PlotXYTRaceFocus(ByRef axis As xyAxisx, ByVal w As Integer, ByVal id As Boolean)
+    Private Sub PlotXYTraceFocus(ByRef axis As xyAxisx, ByVal w As Integer, ByVal id As Boolean)
         Dim mp As Point
         ' A time plot with PlotYes off can be neither grabbed nor dropped.
         If Not axis.PlotYes Then

@@ -8,7 +8,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     '=============== 
-    Sub Value2StringAdjPring(ByVal a As Double)  '將數值依小數後為轉成字串進行排列
+    Sub Value2StringAdjPrint(ByVal a As Double)  '將數值依小數後為轉成字串進行排列
         ' Seven slots, indexes 0 to 6, one for each piece joined on a single line.
         Dim Str(6) As String
 

@@ -109,7 +109,7 @@ Partial Public Class Form1
                                 If ss.Length = 2 Then
                                     HsVariable(HsNo, 0) = ss(0)
                                     HsVariable(HsNo, 1) = ss(1)
-                                    hsTemp = SuLaplace.LaplaceSourceM(ss(1)).Coeffieients2String
+                                    hsTemp = SuLaplace.LaplaceSourceM(ss(1)).Coefficients2String
                                     ' With no "*" the text stays as it is. "a*b" becomes "(a)b".
                                     ' With more than one "*", only the text before the first one
                                     ' is kept.
@@ -171,7 +171,7 @@ Partial Public Class Form1
                                 Debug.Print("tempsssss==== " + token)
                                 temp2 = NDPolynomialMFromString(token)
                                 temp2.Print("@@@@@@@@@@@@@@@@==========      Hs=====    HsNo== " + CStr(HsNo))
-                                HsVariable(HsNo, 2) = temp2.Coeffieients2String
+                                HsVariable(HsNo, 2) = temp2.Coefficients2String
                                 Dim temp3 As New InverseLaplace(temp2)
                                 HsVariable(HsNo, 1) = temp3.TimeDomainString
                                 Exit Select
@@ -184,7 +184,7 @@ Partial Public Class Form1
                                 Debug.Print(" temps=== " + token)
                                 Dim tempH As New MNDPolynomial
                                 tempH.LaplaceSourceMU(token)
-                                hsTemp = tempH.Coeffieients2String
+                                hsTemp = tempH.Coefficients2String
                                 tempss = Split(hsTemp, "*")
                                 hsTemp = tempss(0)
                                 If tempss.Length = 2 Then hsTemp = "(" + hsTemp.Trim + ")" + tempss(1)
@@ -241,7 +241,7 @@ Partial Public Class Form1
                                 ' one Laplace polynomial. Its coefficient and time-domain forms go
                                 ' to columns 2 and 1.
                                 tempH = LaplaceIDEquation(HsVariable(HsNo, 4), token)
-                                hsTemp = tempH.Coeffieients2String
+                                hsTemp = tempH.Coefficients2String
                                 tempss = Split(hsTemp, "*")
                                 hsTemp = tempss(0)
                                 If tempss.Length = 2 Then hsTemp = "(" + hsTemp.Trim + ")" + tempss(1)

@@ -159,7 +159,7 @@ Partial Public Class Form1
 
         ' The names are inverted: PointXmin collects the largest value and PointXmax the smallest.
         ' Both start at the opposite extreme so the first sample replaces them.
-        PointXmin = -Maximun : PointXmax = Maximun : PointYmin = -Maximun : PointYmax = Maximun
+        PointXmin = -Maximum : PointXmax = Maximum : PointYmin = -Maximum : PointYmax = Maximum
 
         If a.SkipXSearch = True Then
             PointXmin = a.xMaxReserve
@@ -393,7 +393,7 @@ Partial Public Class Form1
 
         If a.LabelY = "ﾟ" Then dxm = 0
 
-        PointXmin = -Maximun : PointXmax = Maximun : PointYmin = -Maximun : PointYmax = Maximun
+        PointXmin = -Maximum : PointXmax = Maximum : PointYmin = -Maximum : PointYmax = Maximum
 
         If a.SkipXSearch = True Then
             PointXmin = a.xMaxReserve

@@ -167,7 +167,7 @@ Partial Public Class Form1
         If LiNo < 0 Then Exit Sub
         ' The loop does not stop at a match, so if several nodes share a label, the last one wins.
         For n = 0 To PlotNodeNo    '得到器件节点位置，以新的
-            If PlotNode(n).Lable = L Then
+            If PlotNode(n).Label = L Then
                 ax = Split(PlotNode(n).x, ",")
                 ay = Split(PlotNode(n).y, ",")
                 ' An index past the stored points is clamped to the last point.
@@ -228,7 +228,7 @@ Partial Public Class Form1
                     PlotCircle8(ax1(i), ay1(i), PlotInf.circleR, PlotInf.Color, 1)
                 End If
                 If PlotInf.NodeMark < 2 Then
-                    PlotString(PlotNode(n2).Lable, ax1(i) + 1, ay1(i) + 1, Color.Green)
+                    PlotString(PlotNode(n2).Label, ax1(i) + 1, ay1(i) + 1, Color.Green)
                 End If
             Next i
             ' Drawn last so the focused point appears above the others. NodeiNo must be a valid

@@ -185,7 +185,7 @@ gotType:
     End Sub
     Private Sub PlotRLocusSearchData(ByRef branch As Integer, ByRef rLead(,) As Double, ByRef rTest(,) As Double)
         Dim rootI As Integer, rootJ As Integer, rootSelfRoot As Integer
-        Dim rDistence As Double, rootDmin As Double
+        Dim rDistance As Double, rootDmin As Double
         Dim DBigDouble As Double = 100
         ' Each test root can be claimed by only one branch.
         Dim OkFlag(branch) As Boolean
@@ -205,9 +205,9 @@ gotType:
             ' every distance is NaN, the branch keeps its previous point.
             For rootJ = 0 To branch
                 If (Not OkFlag(rootJ)) Then
-                    rDistence = Math.Sqrt((rLead(rootI, 0) - rTest(rootJ, 0)) ^ 2 + (rLead(rootI, 1) - rTest(rootJ, 1)) ^ 2)
-                    If (rDistence < rootDmin) Then
-                        rootDmin = rDistence
+                    rDistance = Math.Sqrt((rLead(rootI, 0) - rTest(rootJ, 0)) ^ 2 + (rLead(rootI, 1) - rTest(rootJ, 1)) ^ 2)
+                    If (rDistance < rootDmin) Then
+                        rootDmin = rDistance
                         rootSelfRoot = rootJ
                     End If
 
@@ -476,12 +476,12 @@ gotType:
         Pp.WidthTrace = 1
     End Sub
     Private Sub PlotNyquistInsertNearPole(ByRef rDataNo As Integer, ByVal jw As Double, ByVal Hs As NDPolynomial)
-        Dim dDelata As Double = 0.00001, i As Integer, resolution As Integer = 4
+        Dim dDelta As Double = 0.00001, i As Integer, resolution As Integer = 4
         Dim sTest As Complex32, HTest As Complex32
         ' This samples 721 points on an arc of radius 1e-5 centred on jw. It replaces the value at
         ' the pole itself.
         For i = -90 * resolution To 90 * resolution
-            sTest = New Complex32(dDelata * Math.Cos(i * Deg2pi / resolution), jw + dDelata * Math.Sin(i * Deg2pi / resolution))
+            sTest = New Complex32(dDelta * Math.Cos(i * Deg2pi / resolution), jw + dDelta * Math.Sin(i * Deg2pi / resolution))
             HTest = Hs.s2jOmega(sTest)
             rDataNo += 1
             Rdata(rDataNo, 0) = HTest.Real : Rdata(rDataNo, 1) = HTest.Imaginary

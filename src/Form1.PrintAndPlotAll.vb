@@ -166,15 +166,15 @@ Loop3:
                                 yy = yy + DY
                                 PlotString(strr, xx, yy, DY, Color.Blue)
                             Case "BREAK", "BREAKPOINT", "B"
-                                Dim Nplynomial As MathNet.Numerics.Polynomial
-                                Dim Dplynomial As MathNet.Numerics.Polynomial
+                                Dim Npolynomial As MathNet.Numerics.Polynomial
+                                Dim Dpolynomial As MathNet.Numerics.Polynomial
                                 Dim pN As Polynomial
                                 Dim dN As Polynomial
                                 Dim D As Polynomial
-                                Nplynomial = np.N.p.Differentiate
-                                Dplynomial = np.D.p.Differentiate
-                                pN = New Polynomial(Nplynomial)
-                                dN = New Polynomial(Dplynomial)
+                                Npolynomial = np.N.p.Differentiate
+                                Dpolynomial = np.D.p.Differentiate
+                                pN = New Polynomial(Npolynomial)
+                                dN = New Polynomial(Dpolynomial)
                                 ' Computes N*D' - N'*D. Its roots are where d(N/D)/ds = 0, and the
                                 ' sign of the expression does not change them.
                                 D = np.N * dN - pN * np.D

@@ -305,11 +305,11 @@ L3:
         If simulate.Thevenin Then
             PlotString("======  Thevenin's Method ==================", x, y - 10, size, Color.Red)
             y = y + size
-            PlotString("Thevenin's Voltage = " & ele(PlotInf.TNo).VthLs.Coeffieients2String(), x, y, size, Color.Black)
+            PlotString("Thevenin's Voltage = " & ele(PlotInf.TNo).VthLs.Coefficients2String(), x, y, size, Color.Black)
             y = y + size
-            PlotString("Thevenin's Impedance = " & ele(PlotInf.TNo).ZthLs.Coeffieients2String(), x, y, size, Color.Black)
+            PlotString("Thevenin's Impedance = " & ele(PlotInf.TNo).ZthLs.Coefficients2String(), x, y, size, Color.Black)
             y = y + size
-            PlotString("Norton's Current = " & ele(PlotInf.TNo).CnLs.Coeffieients2String(), x, y, size, Color.Black)
+            PlotString("Norton's Current = " & ele(PlotInf.TNo).CnLs.Coefficients2String(), x, y, size, Color.Black)
             y = y + size * 2
             PlotInf.textYdy = y - PlotInf.textY + size
             ' After the Thevenin summary, the connected-load lines are drawn only when
@@ -319,9 +319,9 @@ L3:
             End If
             PlotString("============================================", x, y, size, Color.Red)
             y = y + size
-            PlotString("ZconnectedS = " & ele(PlotInf.TNo).ZconnectedLs.Coeffieients2String(), x, y, size, Color.Black)
+            PlotString("ZconnectedS = " & ele(PlotInf.TNo).ZconnectedLs.Coefficients2String(), x, y, size, Color.Black)
             y = y + size
-            PlotString("VconnectedS = " & ele(PlotInf.TNo).VconnectedLs.Coeffieients2String(), x, y, size, Color.Black)
+            PlotString("VconnectedS = " & ele(PlotInf.TNo).VconnectedLs.Coefficients2String(), x, y, size, Color.Black)
             y = y + size
             Dim connectedIL As InverseLaplace
             connectedIL = New InverseLaplace(ele(PlotInf.TNo).VconnectedLs)
@@ -344,7 +344,7 @@ L3:
                     s = ""
                     y = y + size
                     s = s & FillStringBank(Node(iNode).Label, 5)
-                    s = s & FillStringBank(Node(iNode).VLs.Coeffieients2String(), 30)
+                    s = s & FillStringBank(Node(iNode).VLs.Coefficients2String(), 30)
                     PlotString(s.Trim, x, y, size, Color.Black)
                 End If
             Next
@@ -389,7 +389,7 @@ L3:
             For ijk = 0 To TransFno
                 y = y + size
                 TransF(ijk).H.Simple()
-                ResultText = TransF(ijk).H.Coeffieients2String()
+                ResultText = TransF(ijk).H.Coefficients2String()
                 ' A ResultText of 0 replaces the Laplace form with the time-domain form.
                 If PlotInf.ResultText = 0 Then
                     tempIL = New InverseLaplace(TransF(ijk).H)

@@ -317,7 +317,7 @@ iL12:
 
         ' This runs only when the last parsed element is named M, after all elements are parsed,
         ' and it is passed that element's index.
-        If ele(NoElement).Name = "M" Then comTramsFormaerM(NoElement)
+        If ele(NoElement).Name = "M" Then comTransformerM(NoElement)
 
         ' Any element named Thevenin sends the circuit to comThevenin instead of
         ' comNodeAnalysisSuperpositionSource.
@@ -397,7 +397,7 @@ iL12:
         d1 = New NDPolynomial(1, "3", "1,8,18")
 
         Dim sss As String
-        sss = d1.Coeffieients2String
+        sss = d1.Coefficients2String
         Debug.Print("sss== " & sss)
 
         d1.Print("d1")

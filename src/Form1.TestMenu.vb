@@ -263,23 +263,23 @@ Partial Public Class Form1
 	Private Sub StrAdjToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
 		Dim x As Double
 		x = 1.00000001
-		Value2StringAdjPring(x)
+		Value2StringAdjPrint(x)
 		x = 0.010000001
-		Value2StringAdjPring(x)
+		Value2StringAdjPrint(x)
 		x = 1.99999999
-		Value2StringAdjPring(x)
+		Value2StringAdjPrint(x)
 		x = 2.399999999
-		Value2StringAdjPring(x)
+		Value2StringAdjPrint(x)
 		x = 7 / 3
-		Value2StringAdjPring(x)
+		Value2StringAdjPrint(x)
 		x = -1.00000001
-		Value2StringAdjPring(x)
+		Value2StringAdjPrint(x)
 		x = -0.230000001
-		Value2StringAdjPring(x)
+		Value2StringAdjPrint(x)
 		x = -1.99999999
-		Value2StringAdjPring(x)
+		Value2StringAdjPrint(x)
 		x = -2.399999999
-		Value2StringAdjPring(x)
+		Value2StringAdjPrint(x)
 	End Sub
 	Private Sub FormatToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
 		Dim x As Double
@@ -439,7 +439,7 @@ Partial Public Class Form1
 		Debug.Print(p.EigenValues.ToString())
 		Debug.Print(p.EigenVectors.ToString)
 	End Sub
-	Private Sub Eigne33ToolStripMenuItem_Click(sender As Object, e As EventArgs)
+	Private Sub Eigen33ToolStripMenuItem_Click(sender As Object, e As EventArgs)
 		Dim a(2, 2) As Double
 		Dim ma As MathNet.Numerics.LinearAlgebra.Matrix(Of Double)
 		Dim p As MathNet.Numerics.LinearAlgebra.Factorization.Evd(Of Double)

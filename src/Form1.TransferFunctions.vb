@@ -60,7 +60,7 @@ Partial Public Class Form1
             If parts.Length = 2 Then VI(0) = VI(0) / VI(1)
         End If
 
-        result = VI(0).Coeffieients2String
+        result = VI(0).Coefficients2String
         Return result
 
     End Function
@@ -103,7 +103,7 @@ Partial Public Class Form1
                     Next
             End Select
         End If
-        Debug.Print("s= " & s & "    " & VI.Coeffieients2String)
+        Debug.Print("s= " & s & "    " & VI.Coefficients2String)
 
         Return VI
     End Function

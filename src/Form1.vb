@@ -48,7 +48,7 @@ Partial Public Class Form1
         Me.PastCircuitTextToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.CutCircuitTextToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.AnalysisToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
-        Me.AnalyszsSimulateToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.AnalysisSimulateToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.CircuitText = New System.Windows.Forms.RichTextBox()
         Me.OpenFileDialog1 = New System.Windows.Forms.OpenFileDialog()
         Me.GroundBox = New System.Windows.Forms.TextBox()
@@ -165,16 +165,16 @@ Partial Public Class Form1
         '
         'AnalysisToolStripMenuItem1
         '
-        Me.AnalysisToolStripMenuItem1.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.AnalyszsSimulateToolStripMenuItem})
+        Me.AnalysisToolStripMenuItem1.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.AnalysisSimulateToolStripMenuItem})
         Me.AnalysisToolStripMenuItem1.Name = "AnalysisToolStripMenuItem1"
         Me.AnalysisToolStripMenuItem1.Size = New System.Drawing.Size(116, 34)
         Me.AnalysisToolStripMenuItem1.Text = "Analysis"
         '
-        'AnalyszsSimulateToolStripMenuItem
+        'AnalysisSimulateToolStripMenuItem
         '
-        Me.AnalyszsSimulateToolStripMenuItem.Name = "AnalyszsSimulateToolStripMenuItem"
-        Me.AnalyszsSimulateToolStripMenuItem.Size = New System.Drawing.Size(286, 34)
-        Me.AnalyszsSimulateToolStripMenuItem.Text = "Analysis/Simulate"
+        Me.AnalysisSimulateToolStripMenuItem.Name = "AnalysisSimulateToolStripMenuItem"
+        Me.AnalysisSimulateToolStripMenuItem.Size = New System.Drawing.Size(286, 34)
+        Me.AnalysisSimulateToolStripMenuItem.Text = "Analysis/Simulate"
         '
         'CircuitText
         '
@@ -358,7 +358,7 @@ Partial Public Class Form1
     Friend WithEvents DeleteACircuitToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents SaveTheCircuitsFigureToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents LoadTheCircuitsFigureToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents AnalyszsSimulateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AnalysisSimulateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents CopyCircuitTextToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents PastCircuitTextToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents SaveAsANewCircuitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -32,7 +32,7 @@ Public Class MNDPolynomial
         Dim SST() As String
         Dim tempstr As String
         Dim I As Integer, Ii As Integer
-        Dim tempSngle As Single
+        Dim tempSingle As Single
         Dim temptdomain As String = ""
         SdomainString = ""
         TdomainString = ""
@@ -51,8 +51,8 @@ Public Class MNDPolynomial
         Sort()
         '---- find ILT
         For Ii = 0 To itemNo
-            tempSngle = NPD(Ii).expNas
-            Smode(Ii) = NPD(Ii).Coeffieients2String
+            tempSingle = NPD(Ii).expNas
+            Smode(Ii) = NPD(Ii).Coefficients2String
             ' "+" joins a term only when it has no leading minus and something precedes it.
             If Mid(Smode(Ii), 1, 1) <> "-" Then
                 If SdomainString <> "" Then
@@ -67,10 +67,10 @@ Public Class MNDPolynomial
             ' expNas is cleared so Smode keeps the undelayed s-form, then restored so
             ' InverseLaplace still gets the delay.
             NPD(Ii).expNas = 0
-            Smode(Ii) = NPD(Ii).Coeffieients2String
+            Smode(Ii) = NPD(Ii).Coefficients2String
             Debug.Print("Smode== " & Smode(Ii))
 
-            NPD(Ii).expNas = tempSngle
+            NPD(Ii).expNas = tempSingle
             IL(Ii) = New InverseLaplace(NPD(Ii))
 
 
@@ -198,22 +198,22 @@ Public Class MNDPolynomial
     End Sub
 
     Public Function Print(ByVal ss As String) As String
-        ss &= Coeffieients2String()
+        ss &= Coefficients2String()
         Debug.Print(ss)
         Return ss
     End Function
 
-    Public Function Coeffieients2String() As String
+    Public Function Coefficients2String() As String
         Dim ss As String = ""
         Dim ii As Integer
         If itemNo = -1 Then Return ss
         For ii = 0 To itemNo
             If ii = 0 Then
-                ss &= NPD(ii).Coeffieients2String()
+                ss &= NPD(ii).Coefficients2String()
             ElseIf NPD(ii).C > 0 Then
-                ss &= "+" & NPD(ii).Coeffieients2String()
+                ss &= "+" & NPD(ii).Coefficients2String()
             Else
-                ss &= NPD(ii).Coeffieients2String()
+                ss &= NPD(ii).Coefficients2String()
             End If
         Next
         Return ss

@@ -158,11 +158,11 @@ Public Class NDPolynomial
     End Sub
 
     Public Sub Print(ByVal ss As String)
-        Dim r As String = ss + " : " + Coeffieients2String()
+        Dim r As String = ss + " : " + Coefficients2String()
         Debug.Print(r)
     End Sub
 
-    Public Function Coeffieients2String() As String
+    Public Function Coefficients2String() As String
         Dim r As String
         ' Lp is written as "Lp+" only when it differs from the zero polynomial.
         If (Lp.p.Equals(Me.Null.p)) Then
@@ -189,7 +189,7 @@ Public Class NDPolynomial
     End Function
 
     Public Sub Print()
-        Debug.Print(Coeffieients2String())
+        Debug.Print(Coefficients2String())
     End Sub
 
     ''' <summary>

@@ -60,9 +60,9 @@ Module NDPolynomialMatrix
     ''' Laplace expansion along row 1, recursing down to the 2 by 2 closed form. The matrix must
     ''' be at least 2 by 2 because row 1 is used.
     ''' </summary>
-    Public Function DetermintNDP(ByRef a(,) As NDPolynomial) As NDPolynomial
+    Public Function DeterminantNDP(ByRef a(,) As NDPolynomial) As NDPolynomial
         Dim N As Integer = Math.Sqrt(a.Length) - 1
-        If (N = 1) Then Return DetermintNDP2by2(a)
+        If (N = 1) Then Return DeterminantNDP2by2(a)
 
         Dim detA As New NDPolynomial(0.0)
         Dim temp As NDPolynomial
@@ -72,7 +72,7 @@ Module NDPolynomialMatrix
             ' for each column.
             Dim dA(N - 1, N - 1) As NDPolynomial
             A2dA(1, j, a, dA)
-            temp = a(1, j) * DetermintNDP(dA)
+            temp = a(1, j) * DeterminantNDP(dA)
             ' The cofactor sign along row 1 is (-1)^(1+j), so even j subtracts and odd j adds.
             If (j + 1) Mod 2 <> 0 Then detA -= temp Else detA += temp
         Next
@@ -103,9 +103,9 @@ Module NDPolynomialMatrix
         Next
 
     End Sub
-    Public Function DetermintNDP2by2(ByRef a(,) As NDPolynomial) As NDPolynomial
+    Public Function DeterminantNDP2by2(ByRef a(,) As NDPolynomial) As NDPolynomial
 
-        DetermintNDP2by2 = a(0, 0) * a(1, 1) - a(0, 1) * a(1, 0)
+        DeterminantNDP2by2 = a(0, 0) * a(1, 1) - a(0, 1) * a(1, 0)
 
     End Function
     ''' <summary>
@@ -137,7 +137,7 @@ Module NDPolynomialMatrix
                 A2dA(i, j, a, dA)
                 ' The adjugate is the transpose of the cofactor matrix, so the minor for (i,j)
                 ' is stored at (j,i).
-                adjA(j, i) = DetermintNDP(dA)
+                adjA(j, i) = DeterminantNDP(dA)
             Next
         Next
 
@@ -161,7 +161,7 @@ Module NDPolynomialMatrix
         For i As Integer = 0 To N
             For j As Integer = 0 To N
                 Dim s As String = ss & " : M(" & i & "," & j & ") = "
-                s = s & a(i, j).Coeffieients2String
+                s = s & a(i, j).Coefficients2String
                 Debug.Print(s)
             Next
         Next
@@ -174,7 +174,7 @@ Module NDPolynomialMatrix
 
         For i As Integer = 0 To N
             Dim s As String = ss & " : V(" & i & ") = "
-            s = s & a(i).Coeffieients2String
+            s = s & a(i).Coefficients2String
             Debug.Print(s)
         Next
 
@@ -208,7 +208,7 @@ Module NDPolynomialMatrix
 
         ' The determinant is taken before a is simplified. NDPMatrixSimple then changes the
         ' caller's matrix in place.
-        Dim d As NDPolynomial = DetermintNDP(a)
+        Dim d As NDPolynomial = DeterminantNDP(a)
 
         NDPMatrixSimple(a)
 

@@ -527,7 +527,7 @@ Module ParseElement
 
                     Hs = NDPolynomialMFromString(q(2))
                     Hs.Print("ggggggggggggggHss====   ")
-                    HsVariable(HsNo, 2) = Hs.Coeffieients2String
+                    HsVariable(HsNo, 2) = Hs.Coefficients2String
                     Ht = New InverseLaplace(Hs)
                     HsVariable(HsNo, 1) = Ht.TimeDomainString
                 Else
@@ -552,7 +552,7 @@ Module ParseElement
                     HsVariable(HsNo, 0) = tempV(0)
                     HsVariable(HsNo, 1) = tempV(1)
                     TimeDef = LaplaceSourceM(tempV(1))
-                    Td = TimeDef.Coeffieients2String
+                    Td = TimeDef.Coefficients2String
                     ' Coefficient text "x*y" is rewritten as "(x)*y", the form NDPolynomial
                     ' reads. With more than one "*", only the first part is kept.
                     tempS = Split(Td, "*")
@@ -564,7 +564,7 @@ Module ParseElement
                 ' form above.
                 If eleNum < 2 Then Exit Sub
                 HsVariable(HsNo, 1) = q(2)
-                Hd = LaplaceSourceM(q(2)).Coeffieients2String
+                Hd = LaplaceSourceM(q(2)).Coefficients2String
                 tempS = Split(Hd, "*")
                 Td = tempS(0)
                 If tempS.Length = 2 Then Td = "(" & Td.Trim & ")*" & tempS(1)
@@ -651,7 +651,7 @@ Module ParseElement
                 ' Needs four groups. q(2) and q(3) go to LaplaceIDEquation and are also kept
                 ' in columns 4 and 5.
                 TimeDef = LaplaceIDEquation(HsVariable(HsNo, 4), q(3))
-                Td = TimeDef.Coeffieients2String
+                Td = TimeDef.Coefficients2String
                 tempS = Split(Td, "*")
                 Td = tempS(0)
                 If tempS.Length = 2 Then Td = "(" & Td.Trim & ")*" & tempS(1)
@@ -760,11 +760,11 @@ Module ParseElement
         Dim k As Integer
         Dim temp As String
         Dim tempCount As String
-        Dim tempS(), tempOmeag() As String
+        Dim tempS(), tempOmega() As String
         Dim investigate As String
-        Dim ToOmaga, ToOmagaValue As String
+        Dim ToOmega, ToOmegaValue As String
         investigate = ""
-        ToOmagaValue = ""
+        ToOmegaValue = ""
         ' Lower-casing lets "t" and the wave name match in any case, and the W and 2PI tests
         ' upper-case again. Prefix letters therefore reach String2Value1 in lower case, so M
         ' is read as milli.
@@ -804,30 +804,30 @@ Module ParseElement
                         ' Omega = 50 * 2π ≈ 314.16, and "2pi*ft" marks a frequency sweep. "wt"
                         ' or "w*t" marks an omega sweep. Any other text is read as Omega
                         ' itself.
-                        tempOmeag = Split(investigate, "*")
-                        ToOmaga = CStr(tempOmeag(0)).ToUpper.Trim
-                        Select Case ToOmaga
+                        tempOmega = Split(investigate, "*")
+                        ToOmega = tempOmega(0).ToUpper.Trim
+                        Select Case ToOmega
                             Case "W"
                                 ele.Omega = EmptyOmega
                                 simulate.SweepW = True
                             Case "2PI"
-                                If CStr(tempOmeag(1).ToUpper).Trim = "F" Then
+                                If tempOmega(1).ToUpper.Trim = "F" Then
                                     ele.Omega = EmptyOmega
                                     simulate.SweepF = True
                                 Else
-                                    ToOmagaValue = Str(String2Value1(tempOmeag(1)))
-                                    If IsNumeric(ToOmagaValue) Then
-                                        ele.Omega = Val(ToOmagaValue) * Math.PI * 2
+                                    ToOmegaValue = Str(String2Value1(tempOmega(1)))
+                                    If IsNumeric(ToOmegaValue) Then
+                                        ele.Omega = Val(ToOmegaValue) * Math.PI * 2
                                     Else
                                         Debug.Print(" The format of " & Chr(39) & Chr(39) & investigate & Chr(39) & Chr(39) & " is wrong ! ")
                                         ErrorFlag = True
                                     End If
                                 End If
                             Case Else
-                                ToOmagaValue = Str(String2Value1(tempOmeag(0)))
+                                ToOmegaValue = Str(String2Value1(tempOmega(0)))
 
-                                If IsNumeric(ToOmagaValue) Then
-                                    ele.Omega = Val(ToOmagaValue)
+                                If IsNumeric(ToOmegaValue) Then
+                                    ele.Omega = Val(ToOmegaValue)
                                 Else
                                     Debug.Print(" The format of " & Chr(39) & Chr(39) & " " & investigate & " " & Chr(39) & Chr(39) & " is wrong ! ")
                                     ErrorFlag = True
@@ -1038,7 +1038,7 @@ Module ParseElement
                 NewG.C = 1
         End Select
         NewG.Print("Combine=== ")
-        Return NewG.Coeffieients2String
+        Return NewG.Coefficients2String
     End Function
 
     ''' <summary>

@@ -243,7 +243,7 @@ Module PlotDeclare
         Public eleNo As String
 
         Public PlotType As suCType
-        Public Lable As Integer
+        Public Label As Integer
         Public ConnNo As Integer
         Public Width As Integer
         Public Ox As Integer

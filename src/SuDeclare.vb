@@ -38,9 +38,9 @@ Module SuDeclare
     Public SuFile As JouFile
     '**************************************************************
 
-    Public Maximun As Double = 1.0E+10
+    Public Maximum As Double = 1.0E+10
     ''' <summary>
-    ''' Like Maximun and ZeroError, this is a field, not a constant, and 0.000000001 is 1e-9.
+    ''' Like Maximum and ZeroError, this is a field, not a constant, and 0.000000001 is 1e-9.
     ''' </summary>
     Public ErrorTolerance As Double = 0.000000001
 

@@ -77,7 +77,7 @@ Public Class DcTests
         UI.Simulate("dcV 1,0 10", "R 1,0 1k", "FOO 1,2 3")
         Assert.Equal({"FOO 1,2 3 ? "}, UI.Messages)
         UI.Window.CircuitText.Text = ""
-        UI.Window.AnalyszsSimulateToolStripMenuItem.PerformClick()
+        UI.Window.AnalysisSimulateToolStripMenuItem.PerformClick()
         Assert.Equal({"FOO 1,2 3 ? ", "Please Select a Circuit First !"}, UI.Messages)
         UI.Simulate("T 1,0,2,0 2,1")
         Assert.Equal({"T 1,0,2,0 2,1"}, UI.Messages)

@@ -158,14 +158,14 @@ Public Class FileTests
         UI.Window.CreatANewCircuitToolStripMenuItem.PerformClick()
         UI.Window.CircuitText.Text = String.Join(vbLf, Divider.Skip(1))
         UI.Window.SaveFileToolStripMenuItem1.PerformClick()
-        UI.Window.AnalyszsSimulateToolStripMenuItem.PerformClick()
+        UI.Window.AnalysisSimulateToolStripMenuItem.PerformClick()
         Dim placed = PlotDeclare.PlotNode(0).x
         UI.Messages.Clear()
         UI.Window.SaveTheCircuitsFigureToolStripMenuItem.PerformClick()
         Assert.Empty(UI.Messages)
         UI.Open("figures2.txt")
         UI.Window.CircuitComboBox.SelectedIndex = 0
-        UI.Window.AnalyszsSimulateToolStripMenuItem.PerformClick()
+        UI.Window.AnalysisSimulateToolStripMenuItem.PerformClick()
         PlotDeclare.PlotNode(0).x = "999"
         UI.Window.LoadTheCircuitsFigureToolStripMenuItem1.PerformClick()
         Assert.Equal(placed.Trim, PlotDeclare.PlotNode(0).x.Trim)
@@ -178,7 +178,7 @@ Public Class FileTests
         UI.Messages.Clear()
         UI.Window.SaveTheCircuitsFigureToolStripMenuItem.PerformClick()
         Assert.Contains("Need to analyze this circuit first before store the figure data !", UI.Messages)
-        UI.Window.AnalyszsSimulateToolStripMenuItem.PerformClick()
+        UI.Window.AnalysisSimulateToolStripMenuItem.PerformClick()
         Dim placed = PlotDeclare.PlotNode(0).x
         UI.Window.SaveTheCircuitsFigureToolStripMenuItem.PerformClick()
         Assert.Contains("$$$", File.ReadAllText(f))

@@ -44,7 +44,7 @@ Public Class LaplaceTests
         UI.Window.CircuitComboBox.SelectedIndex = 0
         UI.Messages.Clear()
         UI.Answers.Enqueue("OK")
-        UI.Window.AnalyszsSimulateToolStripMenuItem.PerformClick()
+        UI.Window.AnalysisSimulateToolStripMenuItem.PerformClick()
         Assert.Equal({"No any Element is used ! Continue ?"}, UI.Messages)
     End Sub
 

@@ -50,7 +50,7 @@ Public Module UI
         Open("circuit.txt", {"circuit"}.Concat(lines).ToArray)
         Window().CircuitComboBox.SelectedIndex = 0
         Messages.Clear()
-        Window().AnalyszsSimulateToolStripMenuItem.PerformClick()
+        Window().AnalysisSimulateToolStripMenuItem.PerformClick()
         Return File.ReadAllText("9999Result.txt")
     End Function
 
