@@ -1,7 +1,7 @@
 '▼　Laplace Transform Code
 Imports MathNet.Numerics
 
-Partial Friend Module SuFunction
+Friend Module SuFunction
     ''' <summary>
     ''' Composite Simpson's rule over [a, b] with n intervals. f must hold the n + 1 equally spaced
     ''' samples f(0) to f(n), and n should be even. For a = 0, b = 2, n = 2 and f = {0, 1, 4} (x
